@@ -48,5 +48,14 @@ Namespace lorvaraEurocodeTypes.slab
             PartialInteraction = 2
         End Enum
 
+        Public Enum en_load_combination
+            EC_lc1
+            EC_lc2
+            sls_deflection_imposed_occupancy_partitions
+            sls_deflection_imposed_additional_services_screeds_finishes
+            sls_deflection_dynamic
+            fire
+        End Enum
+
     End Class
 End Namespace
