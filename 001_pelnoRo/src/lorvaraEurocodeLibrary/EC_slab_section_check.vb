@@ -24,6 +24,8 @@ Namespace lorvaraEurocodeLibrary
                                                 ByVal MR_hogging As Double, _
                                                 ByRef UF As Double)
 
+            ' The worse of the sagging and hogging moments, each against its resistance / gamma_M0.
+            UF = Max(Mk_sagging * gamma_M0 / MR_sagging, Mk_hogging * gamma_M0 / MR_hogging)
         End Sub
         ''' <summary>
         ''' Deck web shear resistance V_bRd and its utilisation. This method is also called by the
