@@ -1,8 +1,8 @@
-Imports pelnoRo.sciEurocodeLibrary
-Imports pelnoRo.sciEurocodeLibrary.EC_slab_member_check
-Imports pelnoRo.sciEurocodeSupportCalcs
-Imports CommonTypes = pelnoRo.sciEurocodeTypes.common.types
-Imports SlabTypes = pelnoRo.sciEurocodeTypes.slab.types
+Imports pelnoRo.lorvaraEurocodeLibrary
+Imports pelnoRo.lorvaraEurocodeLibrary.EC_slab_member_check
+Imports pelnoRo.lorvaraEurocodeSupportCalcs
+Imports CommonTypes = pelnoRo.lorvaraEurocodeTypes.common.types
+Imports SlabTypes = pelnoRo.lorvaraEurocodeTypes.slab.types
 
 Partial Public Module modANAL
 
@@ -550,7 +550,7 @@ ErrorHandler:
                 Dim MRcom_array As ArrayList = Nothing
                 Dim VRcom_array As ArrayList = Nothing
                 Dim sls_deflc_array As ArrayList = Nothing
-                Dim EC_slab_use_PIM_results As New sci_cls_utils
+                Dim EC_slab_use_PIM_results As New lorvara_cls_utils
                 ' runPIMethod returns its maximum utilisation through the argument named
                 ' intact_length, and that value is used as the utilisation for combination 1.
                 Call runPIMethod(en_load_combination.EC_lc1, slab_res1, intact_length, MRcom_array, VRcom_array, sls_deflc_array, udlt, Av)
@@ -665,8 +665,8 @@ ErrorHandler:
             gamm0 = Europsf.gamm0
             fyp = Deck.py * 1000000
             Ep = Deck.Em * 1000000000.0
-            stiffening = SlabTypes.en_EC_metal_sheet_stiffening_at_support.none
-            stiffening = SlabTypes.en_EC_metal_sheet_stiffening_at_support.none
+            stiffening = SlabTypes.en_EC_metal_sheet_stiffening_at_support.web_without_stiffening
+            stiffening = SlabTypes.en_EC_metal_sheet_stiffening_at_support.web_without_stiffening
             bt = Deck.st / 1000
             nospans = (Deck.Prop + 1) * SpanType
             VEd1 = CS.VaMW * 1000
@@ -703,7 +703,7 @@ ErrorHandler:
         rbem = Nothing
         rbev = Nothing
         rsls_defc = Nothing
-        Dim EC_slab_use_PIM_results As New sci_cls_utils
+        Dim EC_slab_use_PIM_results As New lorvara_cls_utils
         'load case for imposed partitions and occupancy load
         Call runPIMethod(en_load_combination.sls_deflection_imposed_occupancy_partitions, rslt_pim.slab_res3_sls_deflection_imposed_occupancy_partitions, defq, rbem, rbev, rsls_defc, udlT, Av)
         ' The PIM deflections are in m and are stored in mm.
@@ -867,7 +867,7 @@ ErrorHandler:
         Dim effectiveSpanCase1, hslab, tDeck, rflg, hqd, st, wcr, ufs_MrAa, fire_load_bm, F2c, F3c As Single
         Dim udlT As Double
         Dim rel_slab_moment_array As ArrayList
-        Dim slab_use_PIM_results As sci_cls_utils
+        Dim slab_use_PIM_results As lorvara_cls_utils
         Dim fMax, fM16, fM8M12, fM2C, fM2B As Single
 
         If typeofdeck = typeofdeck_index.Deep_Deck Then
@@ -922,7 +922,7 @@ ErrorHandler:
             End If
         Else
             rel_slab_moment_array = New ArrayList
-            slab_use_PIM_results = New sci_cls_utils
+            slab_use_PIM_results = New lorvara_cls_utils
             ' The fire combination in runPIMethod uses Fire.Leff as the span, so Fire.Leff must
             ' already be set above. The call also records Fire.total_UDL.
             Call runPIMethod(SlabTypes.en_load_combination.fire, slab_res3, udlT, rel_slab_moment_array, rel_slab_moment_array, rel_slab_moment_array, udlT, udlT)
@@ -1250,14 +1250,14 @@ ErrorHandler:
         ' them by 0.1 m, and starts before that point become 0.
         trib_wdth = (SPAN - distance_for_the_intact_length) / 2.0
         pim_seg_array(0).pt(0).coord = 0
-        pim_seg_array(0).pt(0).type = EC_slab_PIM.pim_pttype.st
+        pim_seg_array(0).pt(0).type = EC_slab_PIM.pim_pttype.ptStart
         pim_seg_array(0).pt(0).load_value = total_udl
         pim_seg_array(0).pt(1).coord = distance_for_the_intact_length
-        pim_seg_array(0).pt(1).type = EC_slab_PIM.pim_pttype.ed
+        pim_seg_array(0).pt(1).type = EC_slab_PIM.pim_pttype.ptEnd
         pim_seg_array(0).pt(1).load_value = total_udl
         pim_seg_array(0).loading_width = 1.0
         pim_seg_array(0).perpendicular = False
-        pim_seg_array(0).load_type = EC_slab_PIM.en_load_type.UDL
+        pim_seg_array(0).load_type = EC_slab_PIM.en_load_type.full_UDL
 
         If LC = en_load_combination.EC_lc1 Or LC = en_load_combination.EC_lc2 Or LC = en_load_combination.fire Then
             Dim ul_counter As Integer = 0
@@ -1267,14 +1267,14 @@ ErrorHandler:
                 ul_counter += 1
                 ulc_counter += 1
                 pim_seg_array(ulc_counter).pt(0).coord = Math.Max(lLoad.all(ul_counter, 4) / 1000 - trib_wdth, 0)
-                pim_seg_array(ulc_counter).pt(0).type = EC_slab_PIM.pim_pttype.st
+                pim_seg_array(ulc_counter).pt(0).type = EC_slab_PIM.pim_pttype.ptStart
                 pim_seg_array(ulc_counter).pt(0).load_value = pim_udl(ul_counter)
                 pim_seg_array(ulc_counter).pt(1).coord = Math.Max(lLoad.all(ul_counter, 5) / 1000 - trib_wdth, 0)
-                pim_seg_array(ulc_counter).pt(1).type = EC_slab_PIM.pim_pttype.ed
+                pim_seg_array(ulc_counter).pt(1).type = EC_slab_PIM.pim_pttype.ptEnd
                 pim_seg_array(ulc_counter).pt(1).load_value = pim_udl(ul_counter)
                 pim_seg_array(ulc_counter).loading_width = lLoad.all(ul_counter, 2) / 1000
                 pim_seg_array(ulc_counter).perpendicular = False
-                pim_seg_array(ulc_counter).load_type = EC_slab_PIM.en_load_type.point_load
+                pim_seg_array(ulc_counter).load_type = EC_slab_PIM.en_load_type.line_load
             Next
 
             Dim alrc_counter As Integer = 0
@@ -1285,14 +1285,14 @@ ErrorHandler:
                 ' Line loads are centred on column 4 with width column 2. For example, 1500 and
                 ' 200 span 1.4 to 1.6 m before the shift.
                 pim_seg_array(ulc_counter).pt(0).coord = Math.Max((lLoad.ALR(alrc_counter, 4) - lLoad.ALR(alrc_counter, 2) / 2) / 1000 - trib_wdth, 0)
-                pim_seg_array(ulc_counter).pt(0).type = EC_slab_PIM.pim_pttype.st
+                pim_seg_array(ulc_counter).pt(0).type = EC_slab_PIM.pim_pttype.ptStart
                 pim_seg_array(ulc_counter).pt(0).load_value = pim_pld(alrc_counter)
                 pim_seg_array(ulc_counter).pt(1).coord = Math.Max((lLoad.ALR(alrc_counter, 4) + lLoad.ALR(alrc_counter, 2) / 2) / 1000 - trib_wdth, 0)
-                pim_seg_array(ulc_counter).pt(1).type = EC_slab_PIM.pim_pttype.ed
+                pim_seg_array(ulc_counter).pt(1).type = EC_slab_PIM.pim_pttype.ptEnd
                 pim_seg_array(ulc_counter).pt(1).load_value = pim_pld(alrc_counter)
                 pim_seg_array(ulc_counter).loading_width = 1.0
                 pim_seg_array(ulc_counter).perpendicular = True
-                pim_seg_array(ulc_counter).load_type = EC_slab_PIM.en_load_type.point_load
+                pim_seg_array(ulc_counter).load_type = EC_slab_PIM.en_load_type.line_load
             Next
 
         End If
@@ -1367,7 +1367,7 @@ ErrorHandler:
                 pim_object_use_for_slab.Imajor = Deck.Ix_mean / 1000000000000
         End Select
 
-        slab_res = pim_object_use_for_slab.get_sci_Partial_Interaction_Method(Deck.LongShearMeth)
+        slab_res = pim_object_use_for_slab.lorvara_Partial_Interaction_Method(Deck.LongShearMeth)
 
         maxUF = slab_res.UF_max
         bem = slab_res.bem_for_moment_and_longShear
@@ -1514,8 +1514,8 @@ ErrorHandler:
         Dim pim_slab_check As New EC_slab_section_check
         Dim fypd, gammam0_material_partial_fact, profile_web_height, alphar_profile_inclination, phi_deg As Double
         Dim Vds As CommonTypes.rslt_int
-        Dim en_ec_ms_at_less As SlabTypes.en_EC_metal_sheet_stiffening_at_support = SlabTypes.en_EC_metal_sheet_stiffening_at_support.none
-        en_ec_ms_at_less = SlabTypes.en_EC_metal_sheet_stiffening_at_support.none
+        Dim en_ec_ms_at_less As SlabTypes.en_EC_metal_sheet_stiffening_at_support = SlabTypes.en_EC_metal_sheet_stiffening_at_support.web_without_stiffening
+        en_ec_ms_at_less = SlabTypes.en_EC_metal_sheet_stiffening_at_support.web_without_stiffening
 
         ' half rib width in m
         Bt = (Deck.st - Deck.wcr + Deck.wtr) / 2 / 1000
@@ -1680,8 +1680,10 @@ ErrorHandler:
                 Dim slabA As New EC_slab_section_check
                 ' NS.Va is then overwritten with the governing combination's shear. A tie goes to
                 ' combination 2.
-                slabA.EC_NS_slab_Shear_resist_Cross_section(btop_bottom_width, st, hha, Asl, gammaC, fck, VEdr, VRd1, UF1, strix, rslt1)
-                slabA.EC_NS_slab_Shear_resist_Cross_section(btop_bottom_width, st, hha, Asl, gammaC, fck, VEdrr, VRd2, UF2, strix, rslt2)
+                ' As in the BS branch, a deep deck adds its web resistance Deck.Pw (kN), here in N.
+                Dim deckPw As Double = IIf(typeofdeck = typeofdeck_index.Deep_Deck, Deck.Pw * 1000, 0)
+                slabA.EC_NS_slab_Shear_resist_Cross_section(btop_bottom_width, st, hha, Asl, gammaC, fck, VEdr, VRd1, UF1, strix, rslt1, deckPw)
+                slabA.EC_NS_slab_Shear_resist_Cross_section(btop_bottom_width, st, hha, Asl, gammaC, fck, VEdrr, VRd2, UF2, strix, rslt2, deckPw)
                 ' keep the governing load combination
                 If UF1 > UF2 Then
                     NS.Va = VEdr / 1000.0
@@ -2002,7 +2004,8 @@ ErrorHandler:
             NcWpqm = Deck.Pw * 1000
             ' The edge and intermediate support results are kept separately, and UFee is the
             ' governing value.
-            Call EC_slab_section_check_obj.EC_CS_slab_Web_Crushing_and_Moment_Interaction(Map, vM, mdist, VbmRd, mRd, NcWpqm, UFee, m_s_edge, m_s_intm, strix)
+            Dim UF_R_Case1, UF_R_Case2, MrN_Case1, MrN_Case2 As Double
+            Call EC_slab_section_check_obj.EC_CS_slab_Web_Crushing_and_Moment_Interaction(Map, vM, mdist, VbmRd, mRd, NcWpqm, UFee, m_s_edge, m_s_intm, UF_R_Case1, UF_R_Case2, strix, MrN_Case1, MrN_Case2)
             ufs.ee1 = m_s_edge
             ufs.ee2 = m_s_intm
             ufs.ee = UFee

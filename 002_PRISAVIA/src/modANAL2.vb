@@ -1,4 +1,4 @@
-Imports pelnoRo.sciEurocodeSupportCalcs
+Imports pelnoRo.lorvaraEurocodeSupportCalcs
 
 ''' <summary>
 ''' Holds main analysis routines
@@ -69,12 +69,12 @@ Public Module modANAL2
                                ByRef VaMW As Double, ByRef ManSLS As Double, ByRef VaSLS As Double)
 
         Dim Xind() As Double = Nothing
-        Dim obj_iem As pelnoRo.sciEurocodeSupportCalcs.sci_IEM_method
+        Dim obj_iem As pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_IEM_method
         Dim SBMsag() As Double
         Dim Vi_1() As Double = Nothing
         SBMsag = Nothing
-        obj_iem = New pelnoRo.sciEurocodeSupportCalcs.sci_IEM_method
-        Dim localutils As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+        obj_iem = New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_IEM_method
+        Dim localutils As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
         obj_iem.EIhog_k = EIhog_k
         obj_iem.EIhog_m = EIhog_m
@@ -136,12 +136,12 @@ Public Module modANAL2
                            ByRef VaW As Double, ByRef RaW As Double, ByRef VaMW As Double, ByRef ManSLS As Double, ByRef VaSLS As Double)
 
         Dim Xind() As Double = Nothing
-        Dim obj_iem As pelnoRo.sciEurocodeSupportCalcs.sci_IEM_method
+        Dim obj_iem As pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_IEM_method
         Dim SBMsag() As Double, Vi_1() As Double = Nothing
 
         SBMsag = Nothing
-        obj_iem = New pelnoRo.sciEurocodeSupportCalcs.sci_IEM_method
-        Dim localutils As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+        obj_iem = New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_IEM_method
+        Dim localutils As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
         obj_iem.EIhog_k = EIhog_k
         obj_iem.EIhog_m = EIhog_m
@@ -150,8 +150,8 @@ Public Module modANAL2
         obj_iem.FvRd = FvRd
 
         ' Here the first span starts at index 0, so its interior support sits at 501 and the
-        ' sagging search covers 0–501. Unlike the two-span routine, Ra is read signed from index
-        ' 1.
+        ' sagging search covers 0–501. The end shear at index 1 is negative, so Ra takes its
+        ' magnitude, as in the two-span routine.
         obj_iem.main(SPAN1, SPAN2, SPAN3, span1loadULS, span2loadULS, span3loadULS, patchloadULS, patchloadstart, patchloadend, Xind, Vi_1, SBMsag)
 
 
@@ -162,7 +162,7 @@ Public Module modANAL2
         Man = SBMsag(501)
         VaM = Math.Max(Math.Abs(Vi_1(500)), Math.Abs(Vi_1(501)))
         Va = Math.Abs(Vi_1(500)) + Math.Abs(Vi_1(501))
-        Ra = Vi_1(1)
+        Ra = Math.Abs(Vi_1(1))
 
         xmPindx = Array.IndexOf(SBMsag, Map)
         xmP = obj_iem.get_coordinate_at_indx_position(xmPindx)
@@ -230,14 +230,14 @@ Public Module modANAL2
         Dim pdlevel As Boolean, pdlevel1 As Boolean
         Dim Xind() As Double
         Dim calc_unequal As Boolean
-        Dim iem_f2_object As New pelnoRo.sciEurocodeSupportCalcs.sci_IEM_method
+        Dim iem_f2_object As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_IEM_method
         Dim pdlim As Single
         Dim SBMsag() As Double
         Dim patchloadend As Double, patchloadstart As Double, patchloadSLS As Double, patchloadULS As Double
         Dim Vi_1() As Double
-        Dim sbe_object As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_SimpleBeamEquations
+        Dim sbe_object As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_SimpleBeamEquations
         Dim span1loadSLS As Double, span1loadULS As Double, span2loadSLS As Double, span2loadULS As Double, span3loadSLS As Double, span3loadULS As Double
-        Dim cutils As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+        Dim cutils As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
         span1loadULS = 0
         span2loadULS = 0
@@ -646,7 +646,7 @@ Public Module modANAL2
                                             ByRef VaSLS As Double, ByRef ManSLSMaxReac As Double)
 
         Dim m_index As Integer
-        Dim localutils As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+        Dim localutils As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
         ' MIN5 returns the most negative sagging moment and sets m_index to its case (1 to 5).
         ' Every later MAX5 call overwrites m_index, so each Select uses the case of the call just

@@ -27,6 +27,9 @@ Module modGLB
         Public defii() As Double ' Total deflection (mm)
         Public defAi() As Double ' Deflection in Stage A  (mm)
         Public defDi() As Double ' Deflection in Stage D  (mm)
+        Public defPropRem() As Double
+        Public pdist As Short
+        Public udlT, MrN, MrP, Vr, Vrv, Vrb, VS, Pw, def, def1, defA, defD, defP, defpr, defSuperPonding, def_Case1exclPond, def_Case1inclPond, def_Case2exclPond, def_Case2inclPond, def_Case3exclPond, def_Case3inclPond, V_deck, V_bar, M_bar, V_stud, vc, v, VRc, VRp, tauRD, kv, eta, Vpr, pv_Renamed, pb, Man, Map, MaPn, Va, Vas, Vaspr, RLM, RLP, VaM, xmP, RcUP, ManW, VaW, Av, Lv, MposMax, DiposMax, DAposMax, DDposMax, VaMW, VaWMaxReac, ManWMaxReac, VaMWMaxReac, VaMMaxOverallShear, VAMWMaxIntermShear, ManWMaxIntermShear, ManSLS, VaSLSMaxHog, VaSLS, ManSLSMaxReact, sigma_hog_sls, sigma_sag_sls, udlT_ec1, udlT_ec2, Map1_EC, Map2_EC, Va1_EC, Va2_EC, Vas1_EC, Vas2_EC, Av1_EC, Av2_EC, Lv1_EC, Lv2_EC As Single
         Public Sub Initialize()
             ' ReDim allocates fresh zeroed arrays of nPoints + 1 entries (0 To nPoints) and
             ' discards earlier values, so set nPoints first. For example, nPoints = 40 gives 41
@@ -97,6 +100,7 @@ Module modGLB
         Public Mi() As Single ' Bending moment (kN.m)
         Public di() As Single  ' Depth of the point from centre (mm)
         Public FBond() As Single
+        Public FibreSpan, Span1, Span2, clearSpan, Leff, FIL1, FIL2, SLW, ilo, ilp, total_UDL, Ma, Mhog, Msag, Mr, MposMax, upLift, Meth, prd, prdMax, Pro, UF1, UF2, UF_bond, UFbar, UFfib As Single
         Public Sub initialize()
             ' Adj_mom always gets at least 51 entries (0 To 50). For example, FireDataCount = 10
             ' gives Adj_mom 51 entries and the other arrays 11.
@@ -125,6 +129,7 @@ Module modGLB
         Public ALLflg() As Boolean '     True if ALL(i) is input as a range.
         Public ALRt() As String 'Text for each reference loading stage
         Public ALLt() As String 'Text for each loading stage (ie. ALL) 
+        Public ilo, ilc, ilp, scs, sfi, ssd, reinft, NFL, dlc, dlcp, dlcD, dlcW, dld, dlc_no_ponding_unfact, dlc_SuperPonding, dlcp_SuperPonding, dlcP_case1, dlcP_case2, dlcP_case3, cdL, idL, tdL, cdLA, idLA, tdLA, cdLnP, cdLAnP, cdLnPcrit, cdLPcrit, Man, MbN, MaC, MbC, MaS, MbS, VaN, VbN, VaC, VbC, Vas, VbS As Single
         'NOTE: ALLt(0) is the description of the loading which if the user selectes no LOADING from menu then code will set automatically Top and self weigth loadings
         Public Sub Initialize()
             ' Sizes are fixed at 21 loading stages by 13 cells whatever the point count. Indexing
@@ -138,4 +143,151 @@ Module modGLB
     Public B_Vert_shear_on_dowels As Single '     Width of concrete under dowel
 
     Public strix As String = String.Empty ' Holds the punch-shear type of Punching_shear calculation for strings in EC2_Flowchart.vb etc.    
+
+    Structure DeckData
+        Public Name As String
+        Public grName, Indx As Short
+        Public LongShearMeth As en_longShearMeth
+        Public Ap, Ape, br, class_Renamed, clearSpan, db, dc, dd, ds_M, ds_V, Em, Fbar, Fcon, fdeck, h, Ix, Ix_dyn, Ix_Long, Ix_mean, Ixh, Ixh_h_case1, Ixh_s_case2, Ixh_sls_case3, Kr, Mr, EIhog_k, EIhog_m, leff, MrN, MrP, Prop, Pw, py, pyR, rho, st, t, tau, tn, wcr, wt, wtr, yp, PNA, z, Sx, Zx, Vr, bearingW, intRadius, MfRd, MplRd, FibreDataRefYield, WCC As Single
+    End Structure
+    Structure SlabData
+        Public class_Renamed As String
+        Public reinfType As reinforcement_type
+        Public type, alpha, fck, fcu, h, hs, rhoD, RhoS, rhoW, clearSpan, Leff, Ix_dyn, Ix_Long, Ix_mean, Ixu, Ixc, vcd, AcGross, Ecm, Frequency, fctm, fctk05, fctk95 As Single
+    End Structure
+    Structure ConcreteProps
+        Public class_Renamed As String
+        Public fcu, fck, fctk05, fctk95 As Single
+    End Structure
+    Structure MeshData
+        Public type, CalculatedMesh As String
+        Public Meth As ReinfDesignMethod
+        Public msgDisplay As Boolean
+        Public layer As Integer
+        Public A, cover, dia, py, wt, limitCover As Single
+    End Structure
+    Structure BarData
+        Public type, CalculatedBar As String
+        Public Meth As ReinfDesignMethod
+        Public A, Apm, dia, py, yr, wt, Area_transv_reinf_concentr_load As Single
+    End Structure
+    Structure StudData
+        Public No As Short
+        Public Use As Boolean
+        Public dia, pa, pa1, pa2 As Single
+    End Structure
+    Structure PunchData
+        Public failLoad As String
+        Public loadType As Integer
+        Public ds, W_total, VS, shearA, punchVMax, punchVdes, nu_Rdmax, nu_Rdc, ShearA_conc, ShearA_control As Single
+    End Structure
+    Structure UKpsfData
+        Public dead, Fire, live, sdead As Single
+    End Structure
+    Structure EuroPsfValues
+        Public gamg, gamq, gamm0, gamm1, gamc, gams, gamma_VS, xi, psi, psi0, psi1, psi2, psiS As Single
+    End Structure
+    Structure UFsData
+        Public cs, ns, def, Fire, MAX, aa, aaP, aaN, bb, cc, dd, dd1, dd2, ee, ee1, ee2, ff, gg, gg1, gg2, hh, ii, i2, i21, i22, jj, kk, ll, mm, nn, oo, pp, sls_sigma_hog, sls_sigma_sag As Single
+    End Structure
+    Structure ProjectData
+        Public icode As design_code
+        Public iLocale As en_locale
+        Public iNAD As pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs
+        Public version As Integer
+    End Structure
+    Structure AnalysisOptions
+        Public IEMflag, isPondingApplied, PermanentFormwork, SimplySupportedCS As Boolean
+    End Structure
+    Structure FibreFlags
+        Public Flag As Boolean
+    End Structure
+    Structure PIMResults
+        Public slab_res1_uls_lc1, slab_res2_uls_lc2, slab_res3_sls_deflection_imposed_occupancy_partitions, slab_res4_sls_deflection_imposed_additional_services_screeds_finishes, slab_res5_sls_deflection_dynamic, slab_res6_fire As pelnoRo.lorvaraEurocodeLibrary.EC_slab_member_check.EC_slab_PIM.pim_results_type
+    End Structure
+
+    Public Deck As DeckData
+    Public Slab As SlabData
+    Public ConcreteData() As ConcreteProps
+    Public Mesh As MeshData
+    Public Bar As BarData
+    Public Stud As StudData
+    Public Punch As PunchData
+    Public UKpsf As UKpsfData
+    Public Europsf As EuroPsfValues
+    Public Europsfdata() As EuroPsfValues
+    Public ufs As UFsData
+    Public curProject As ProjectData
+    Public AnOptions As AnalysisOptions
+    Public Fibre As FibreFlags
+    Public rslt_pim As PIMResults
+    Public rslt_intermediate As pelnoRo.lorvaraEurocodeTypes.common.types.rslt_int
+    Public NS, CS As ForcesAndResistances
+    Public Fire As FireData
+    Public lLoad As loadings
+    Public double_equal As Class_Analysis_3
+
+    ' Error state, session and inputs
+    Public lError_Code As Integer
+    Public lError_Message, lError_Source As String
+    Public Ver, IssueDate, MyAppPath, envfile, msg As String
+    Public DataSaveD, AnFlag, InFlag, iStarting, Starting As Boolean
+    Public SFlag, FFlag, vFlag, pFlag, bad_data As Short
+    Public nPoints, nDiv, curVersion As Integer
+    Public typeofdeck As typeofdeck_index
+    Public SpanType As spanType_index
+    Public conType, conStage As Short
+    Public SPAN, SPAN1, SPAN2, SPAN3, SupWidth, propWidth, pdlim, FBond_Lim, Vdove As Single
+    Public NUMALL, NUMALR As Single
+    Public ConcNo As Short
+    Public UserselectedCalulateMinBar, UserselectedCalulateMinMesh, Call_Modify_MRCurve As Boolean
+
+    ' Normal-stage diagram arrays
+    Public tM(), tV(), Defi(), defA() As Single
+
+    ' Fire input tables
+    Public lFireDataArray() As Single
+    Public FireDataArray(,) As Single
+    Public lFireDataArrayCounter As Long
+    Public Phi(), Mom_Res(), eav(), DeckForce() As Single
+    Public DataPts As Long
+
+    ' Fire analysis working state
+    Public FIL, FIL1, FIL2 As Single
+    Public barpos, barpy, deckpy, cover As Single
+    Public ADL(), ADLWid(), ADL_start(), ADL_end(), PtL(), PtWid(), locPtL() As Single
+    Public numAD, numPtL, nseg, segS, found, Max_Stat, Bond_Stat, sign As Short
+    Public xl, P_cen, ADL_mom, PtL_mom, SumADLa, SumADLb, SumPtLa, SumPtLb, ReactionA, ReactionB, ReactA_Tot, ReactB_Tot, FindPhi, FindPhi_inc, FindPhi_prev, Def_prev, Defl_limit, Defl_max, Max_mom, Min_mom, Max_App_Mom, FForce_Max, bond_len, BLen_Max, max_strain, Phi_max, Phi_Max_mom, Phi_Min_mom As Single
+    Public FibreMaxSupMom, FibreMaxSpanMom, FibreMaxSpanLoc, FibreForceinSteelDeck, FibreAppliedShear, FibreShearBondCapacity, FibreBondUnityFactor As Single
+    Public Pass, SagFail, HogFail, High_Rot, MaxRot, NoSolution, Limits, Single_Span, EndofDate, Fibre_Fail, lastR, First_Pass, LastStep, Out_fibre, OutputBendingDeflectionTable As Boolean
+
+    Enum spanType_index
+        stSINGLE = 1
+        stDOUBLEorCONTINUOUS = 2
+        stMULTIPLE = 3
+    End Enum
+    Enum reinforcement_type
+        rtFibre = 0
+        rtMesh = 1
+    End Enum
+    Enum design_code
+        BS5950 = 0
+        EC3_EC4 = 1
+    End Enum
+    Enum en_locale
+        L01_UK = 1
+        L02_NewZealand
+        L03_rest_of_the_world
+        L04_Ireland
+        L05_Netherlands
+        L06_other
+    End Enum
+    Enum ReinfDesignMethod
+        mdManual
+    End Enum
 End Module
+
+Public Enum typeofdeck_index
+    Deep_Deck = 0
+    Shallow_Deck = 1
+End Enum

@@ -1,6 +1,6 @@
 Option Explicit On
 Imports System.Math
-Imports pelnoRo.sciEurocodeLibrary
+Imports pelnoRo.lorvaraEurocodeLibrary
 
 Module modUTIL
 

@@ -3636,22 +3636,22 @@ L0:     Error_Code = Err.Number
         Select Case iLocale
             Case 0
                 curProject.iLocale = modGLB.en_locale.L06_other
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.UK_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_UK
             Case 1
                 curProject.iLocale = modGLB.en_locale.L01_UK
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.UK_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_UK
             Case 2
                 curProject.iLocale = modGLB.en_locale.L02_NewZealand
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.UK_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_UK
             Case 3
                 curProject.iLocale = modGLB.en_locale.L03_rest_of_the_world
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.UK_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_UK
             Case 4
                 curProject.iLocale = modGLB.en_locale.L04_Ireland
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.Ireland_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_Ireland
             Case 5
                 curProject.iLocale = modGLB.en_locale.L05_Netherlands
-                curProject.iNAD = pelnoRo.sciEurocodeTypes.common.types.en_EC_NADs.Netherlands_NAD
+                curProject.iNAD = pelnoRo.lorvaraEurocodeTypes.common.types.en_EC_NADs.NAD_Holland
 
         End Select
 
@@ -4388,7 +4388,7 @@ L0:     Error_Code = Err.Number
                 End If
             Else
 
-                Dim objclsUlts As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+                Dim objclsUlts As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
                 ReDim tMa(NumberOfPoints)
                 ReDim tVa(NumberOfPoints)
@@ -4540,7 +4540,7 @@ L0:     Error_Code = Err.Number
                 Arr_num_pos_of_ELE_LC2(iEC) = Arr_num_pos_of_ELE_LC1(iEC)
             Next
 
-            Dim clsUlts As New pelnoRo.sciEurocodeSupportCalcs.sci_cls_utils
+            Dim clsUlts As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
             ReDim tMa(NumberOfPoints - 1)
             ReDim tVa(NumberOfPoints - 1)
