@@ -162,7 +162,10 @@ Partial Public Module modANAL
 
                 Dim Map, RLP, xmP, ManW, MaPn, RLM, VaW, VaMW, VaWMaxReac, ManWMaxReac, VaMWMaxReac, VaMMaxOverallShear, VAMWMaxIntermShear, ManWMaxIntermShear As Double
                 Dim ManSLS, VaSLSMaxHog, VaSLS, ManSLSMaxReact, RcUP, def1, cz_c, defdp As Double
-                calcCSForces2(SPAN1, SPAN2, SPAN3, EffectiveLength1, EIsagp, EIhog, V_bRd, Slab.rhoW, sagM_Rd, Deck.EIhog_k, Deck.EIhog_m, Europsf.gamg, Europsf.gamq, LOADxGAMMA, gll1, gll2, dlcsWandLOADsxGAMMAf, Prop_no_items, Deck.Prop, Deck.Em, Deck.Ix, _
+                ' A propped deck is analysed as equal bays between the supports and the props.
+                Dim bay1 As Double = SPAN1, bay2 As Double = SPAN2, bay3 As Double = SPAN3
+                If Deck.Prop > 0 Then bay1 = SPAN / (Deck.Prop + 1) : bay2 = bay1 : bay3 = bay1
+                calcCSForces2(bay1, bay2, bay3, EffectiveLength1, EIsagp, EIhog, V_bRd, Slab.rhoW, sagM_Rd, Deck.EIhog_k, Deck.EIhog_m, Europsf.gamg, Europsf.gamq, LOADxGAMMA, gll1, gll2, dlcsWandLOADsxGAMMAf, Prop_no_items, Deck.Prop, Deck.Em, Deck.Ix, _
                             Map, RLP, xmP, ManW, MaPn, RLM, VaW, VaMW, VaWMaxReac, ManWMaxReac, VaMWMaxReac, VaMMaxOverallShear, VAMWMaxIntermShear, ManWMaxIntermShear, _
                             ManSLS, VaSLSMaxHog, VaSLS, ManSLSMaxReact, RcUP, def1, def, cz_c, defdp, procced_with_additional_loads, error_msg_4_conditional_load_proceedance, defModIteration, pd_F)
                 lLoad.dlcp = defdp
@@ -1273,6 +1276,8 @@ ErrorHandler:
                 pim_seg_array(ulc_counter).pt(1).type = EC_slab_PIM.pim_pttype.ptEnd
                 pim_seg_array(ulc_counter).pt(1).load_value = pim_udl(ul_counter)
                 pim_seg_array(ulc_counter).loading_width = lLoad.all(ul_counter, 2) / 1000
+                ' The same slab-edge limit as Slab_Width_limit_Side1/2 below: the slab is wide.
+                pim_seg_array(ulc_counter).WidthLimitSlabEdge = 100000
                 pim_seg_array(ulc_counter).perpendicular = False
                 pim_seg_array(ulc_counter).load_type = EC_slab_PIM.en_load_type.line_load
             Next
