@@ -1,0 +1,69 @@
+Public Class BS5950Tests
+
+    <Fact>
+    Public Sub Single_span_analysis_matches_hand_checks()
+        Dim p = Host.Load("bs_slab.txt")
+        Assert.True(p.analyse())
+        Assert.Equal(0, p.Error_Code)
+        Host.Near(p.ns_udlT * 9 / 8, p.ns_Map, 0.001)
+        Host.Near(p.ns_udlT * 3 / 2, p.ns_Va, 0.001)
+        Host.Near(5 * 4.5 * 3 ^ 4 / (384 * 205000000.0 * p.slab_Ix_mean / 1000000000000.0) * 1000, p.ns_def, 0.01)
+        Assert.InRange(p.ufs_cs, 0.1, 1)
+        Assert.InRange(p.ufs_ns, 0.1, 1)
+        Assert.InRange(p.ufs_def, 0.1, 1)
+    End Sub
+
+    <Theory>
+    <InlineData("spanType = 2", "span2 = 3.0")>
+    <InlineData("spanType = 2", "span2 = 2.4")>
+    <InlineData("spanType = 3", "span2 = 3.0")>
+    <InlineData("deck_Prop = 1", "propWidth = 100")>
+    Public Sub Construction_stage_of_continuous_and_propped_decks(a As String, b As String)
+        Dim oneSpan = Host.Load("bs_slab.txt")
+        Assert.True(oneSpan.printCS())
+        Dim singleMap As Single = oneSpan.cs_Map
+        Dim p = Host.Load("bs_slab.txt", a, b)
+        Assert.True(p.printCS())
+        Assert.Equal(0, p.Error_Code)
+        Assert.InRange(p.cs_Map, 0.1 * singleMap, 0.9 * singleMap)
+        Assert.True(p.cs_Man > 0)
+    End Sub
+
+    <Fact>
+    Public Sub Normal_stage_with_a_point_load()
+        Dim p = Host.Load("bs_slab.txt", "addPointLoad 3 4 100 50 1500 200")
+        Assert.True(p.analyse())
+        ' The factored point load at midspan adds to the UDL moment.
+        Assert.True(p.ns_Map > p.ns_udlT * 9 / 8 + 1)
+        Assert.True(p.CalcGraphics(7))
+        Host.Near(p.ns_Map, -p.tM(4), 0.01)
+        Assert.Equal(1.5F, p.Position(4))
+    End Sub
+
+    <Fact>
+    Public Sub Graphics_51_point_branch_is_one_based()
+        Dim p = Host.Load("bs_slab.txt")
+        p.analyse()
+        Assert.True(p.CalcGraphics(51))
+        Host.Near(-p.ns_Map, p.tM(26), 0.001)
+        Assert.Equal(0.0F, p.tM(1))
+        Assert.True(p.DefT(26) < 0)
+        Assert.Equal(0.0F, p.tM(52))
+        Assert.NotEqual(0, p.Error_Code)
+    End Sub
+
+    <Fact>
+    Public Sub Deep_deck_and_minimum_reinforcement()
+        Dim p = Host.Load("bs_slab.txt", "typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
+                          "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000",
+                          "deck_MrP = 55", "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7",
+                          "supwidth = 200", "bar_dia = 16", "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100")
+        Assert.True(p.analyse())
+        Assert.True(p.ns_Vr > 60)
+        Assert.InRange(p.ufs_ns, 0.1, 1)
+        Dim m = Host.Load("bs_slab.txt", "mesh_type = ")
+        m.analyse()
+        Assert.StartsWith("A", m.mesh_CalculatedMesh)
+    End Sub
+
+End Class
