@@ -1,0 +1,71 @@
+Public Class FireTests
+
+    Private Shared ReadOnly DeepDeck() As String = {"typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
+        "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000", "deck_MrP = 55",
+        "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7", "supwidth = 200", "bar_dia = 16",
+        "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100"}
+
+    <Fact>
+    Public Sub Shallow_deck_mesh_fire_BS_hand_check()
+        Dim p = Host.Load("bs_slab.txt")
+        Assert.True(p.analyse())
+        ' Fire load 0.8*ilo + ilp plus the self weights over Leff = 3.0 - 0.1 m.
+        Host.Near(0.8 * 3.5 + 1.0, p.fire_FIL1 + p.fire_FIL2, 0.0001)
+        Host.Near((p.fire_FIL1 + p.fire_FIL2 + p.fire_SLW) * 2.9 ^ 2 / 8, p.fire_Ma, 0.001)
+        Host.Near(p.fire_Ma / p.fire_Mr, p.ufs_Fire, 0.001)
+        Dim mr60 As Single = p.fire_Mr
+        ' A longer fire period heats the mesh further and lowers the resistance.
+        Dim q = Host.Load("bs_slab.txt", "fire_prd = 120")
+        q.analyse()
+        Assert.True(q.fire_Mr < mr60)
+    End Sub
+
+    <Fact>
+    Public Sub Shallow_deck_continuous_and_bar_method_EC()
+        Dim p = Host.Load("ec_slab.txt", "spanType = 2", "span2 = 3.0")
+        Assert.True(p.analyse())
+        ' Two spans add the hogging capacity to the span resistance.
+        Assert.True(p.fire_Mr > p.fire_Msag)
+        Assert.Equal(-1.0F, p.fire_upLift)
+        Host.Near(p.out_Fire_total_UDL * 1, 4.401649 + 0.5 * 4.5, 0.001)
+        Dim q = Host.Load("ec_slab.txt", "fire_Meth = 1", "bar_dia = 12", "bar_py = 500", "bar_yr = 30")
+        Assert.True(q.analyse())
+        ' The other method takes the sagging resistance from the bars alone.
+        Assert.Equal(0.0F, q.fire_Mhog)
+        Assert.InRange(q.ufs_Fire, 0.01, 1)
+    End Sub
+
+    <Theory>
+    <InlineData("deck_h = 225", "conType = 1")>
+    <InlineData("deck_h = 225", "conType = 2")>
+    <InlineData("deck_h = 210", "conType = 1")>
+    Public Sub Deep_deck_fire_tables(depth As String, support As String)
+        Dim p = Host.Load("ec_slab.txt", DeepDeck.Concat({depth, support}).ToArray())
+        Assert.True(p.analyse())
+        Assert.Equal(0, p.Error_Code)
+        Assert.True(p.fire_Msag > 0)
+        Host.Near(p.fire_Ma / p.fire_Mr, p.ufs_Fire, 0.001)
+    End Sub
+
+    <Fact>
+    Public Sub Fibre_slab_with_fire_data()
+        Dim p = Host.Load("fibre_slab.txt")
+        Assert.True(p.analyse())
+        Assert.Equal(0, p.Error_Code)
+        Assert.Equal(9999800.0F, p.Max_mom)
+        Assert.Equal(-7999900.0F, p.Min_mom)
+        Assert.True(p.FibreMaxSupMom > 0)
+        Assert.True(p.FibreMaxSpanMom < 0)
+        Host.Near(Math.Max(p.Fire_UF1, p.Fire_UF2), p.ufs_Fire, 0.0001)
+        Assert.Equal(50.0F, p.FibreShearBondCapacity)
+    End Sub
+
+    <Fact>
+    Public Sub Fibre_slab_without_fibre_data_is_an_error()
+        Dim p = Host.Load("ec_slab.txt", "slab_reinfType = 0", "fire_prdmax = 120")
+        Assert.False(p.analyse())
+        Assert.Equal(&H800407D1, p.Error_Code)
+        Assert.Equal("Fire fibre data were not supplied.", p.Error_Message)
+    End Sub
+
+End Class
