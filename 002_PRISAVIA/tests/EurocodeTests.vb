@@ -35,6 +35,8 @@ Public Class EurocodeTests
         Assert.InRange(p.ufs_ns, 0.1, 1)
         Assert.InRange(p.ufs_def, 0.1, 1)
         Assert.InRange(p.ufs_Fire, 0.1, 1)
+        ' Natural frequency from the dynamic deflection, 18/sqrt(mm).
+        Host.Near(18 / Math.Sqrt(p.ns_defD), p.out_Slabdata_Frequency, 0.0001)
     End Sub
 
     <Theory>
@@ -51,6 +53,18 @@ Public Class EurocodeTests
         Assert.Equal(0, p.Error_Code)
         Assert.InRange(p.cs_Map, 0.5 * singleMap, 0.95 * singleMap)
         Assert.True(p.ufs_ee > 0)
+    End Sub
+
+    <Fact>
+    Public Sub Partial_interaction_lowers_the_sagging_resistance()
+        Dim mk = Host.Load("ec_slab.txt")
+        mk.analyse()
+        Dim mkResistance As Single = mk.ns_MrP
+        Dim p = Host.Load("ec_slab.txt", "deck_LongShearMeth = 2")
+        Assert.True(p.analyse())
+        Assert.True(p.ns_MrP < mkResistance)
+        ' Longitudinal shear is within the partial-interaction moment check, not the m-k check.
+        Assert.Equal(0.0F, p.ufs_gg)
     End Sub
 
     <Fact>
@@ -117,6 +131,10 @@ Public Class EurocodeTests
         Assert.True(p.DefT(6) < 0)
         Assert.Equal(0.0F, p.tM(12))
         Assert.Equal(-2147219494, p.Error_Code)
+        ' The normal-stage element results: the last element centroid lies inside the span.
+        Assert.InRange(p.ns_defii(5), 0.0001, 0.01)
+        Assert.Equal(0.0F, p.ns_xi(100000))
+        Assert.NotEqual(0, p.Error_Code)
     End Sub
 
     <Fact>

@@ -58,6 +58,15 @@ Public Class FireTests
         Assert.True(p.FibreMaxSpanMom < 0)
         Host.Near(Math.Max(p.Fire_UF1, p.Fire_UF2), p.ufs_Fire, 0.0001)
         Assert.Equal(50.0F, p.FibreShearBondCapacity)
+        Assert.Equal(2900.0F, p.out_Fire_Span1)
+        Host.Near(p.FibreMaxSpanMom, p.out_Fire_Adj_mom / 1000000.0, 0.0001)
+        Assert.Equal(p.FibreForceinSteelDeck, p.out_Fire_Force)
+        Assert.Equal(p.FibreBondUnityFactor, p.out_Fire_UF_bond)
+        ' The fire diagram points run along both spans.
+        Assert.True(p.Fire_xi(10) > p.Fire_xi(2))
+        Assert.NotEqual(0.0F, p.Fire_Mi(5))
+        Assert.Equal(0.0F, p.Fire_xi(11))
+        Assert.Equal(-2147219489, p.Error_Code)
     End Sub
 
     <Fact>

@@ -3144,70 +3144,73 @@ Namespace PRISAVIA_DLL
     <ComVisible(True)>
     Public Property out_Max_Stat() As Single
         Get
-            out_Max_Stat = lout_Max_Stat
+            out_Max_Stat = Max_Stat
         End Get
         Set(ByVal Value As Single)
-            lout_Max_Stat = Value
+            Max_Stat = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_Span1() As Single
         Get
-            out_Fire_Span1 = lout_Fire_Span1
+            out_Fire_Span1 = Fire.Span1
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_Span1 = Value
+            Fire.Span1 = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_Span2() As Single
         Get
-            out_Fire_Span2 = lout_Fire_Span2
+            out_Fire_Span2 = Fire.Span2
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_Span2 = Value
+            Fire.Span2 = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_Force() As Single
         Get
-            out_Fire_Force = lout_Fire_Force
+            ' The fibre fire result at the governing segment; 0 before a fibre analysis.
+            If Not Fire.Force Is Nothing Then out_Fire_Force = Fire.Force(Bond_Stat)
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_Force = Value
+            Fire.Force(Bond_Stat) = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_FBond() As Single
         Get
-            out_Fire_FBond = lout_Fire_FBond
+            ' The fibre fire result at the governing segment; 0 before a fibre analysis.
+            If Not Fire.FBond Is Nothing Then out_Fire_FBond = Fire.FBond(Bond_Stat)
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_FBond = Value
+            Fire.FBond(Bond_Stat) = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_UF_bond() As Single
         Get
-            out_Fire_UF_bond = lout_Fire_UF_bond
+            out_Fire_UF_bond = Fire.UF_bond
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_UF_bond = Value
+            Fire.UF_bond = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Fire_Adj_mom() As Single
         Get
-            out_Fire_Adj_mom = lout_Fire_Adj_mom
+            ' The fibre fire result at the governing segment; 0 before a fibre analysis.
+            If Not Fire.Adj_mom Is Nothing Then out_Fire_Adj_mom = Fire.Adj_mom(Max_Stat)
         End Get
         Set(ByVal Value As Single)
-            lout_Fire_Adj_mom = Value
+            Fire.Adj_mom(Max_Stat) = Value
         End Set
     End Property
 
@@ -3223,40 +3226,40 @@ Namespace PRISAVIA_DLL
     <ComVisible(True)>
     Public Property out_Slabdata_Frequency() As Single
         Get
-            out_Slabdata_Frequency = lout_Slabdata_Frequency
+            out_Slabdata_Frequency = Slab.Frequency
         End Get
         Set(ByVal Value As Single)
-            lout_Slabdata_Frequency = Value
+            Slab.Frequency = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_Bond_Stat() As Single
         Get
-            out_Bond_Stat = lout_Bond_Stat
+            out_Bond_Stat = Bond_Stat
         End Get
         Set(ByVal Value As Single)
-            lout_Bond_Stat = Value
+            Bond_Stat = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_sigma_sag_sls() As Single
         Get
-            out_sigma_sag_sls = lout_sigma_sag_sls
+            out_sigma_sag_sls = CS.sigma_sag_sls
         End Get
         Set(ByVal Value As Single)
-            lout_sigma_sag_sls = Value
+            CS.sigma_sag_sls = Value
         End Set
     End Property
 
     <ComVisible(True)>
     Public Property out_sigma_hog_sls() As Single
         Get
-            out_sigma_hog_sls = lout_sigma_hog_sls
+            out_sigma_hog_sls = CS.sigma_hog_sls
         End Get
         Set(ByVal Value As Single)
-            lout_sigma_hog_sls = Value
+            CS.sigma_hog_sls = Value
         End Set
     End Property
 
