@@ -14,15 +14,16 @@ Public Class BS5950Tests
     End Sub
 
     <Theory>
-    <InlineData("spanType = 2", "span2 = 3.0")>
-    <InlineData("spanType = 2", "span2 = 2.4")>
-    <InlineData("spanType = 3", "span2 = 3.0")>
-    <InlineData("deck_Prop = 1", "propWidth = 100")>
-    Public Sub Construction_stage_of_continuous_and_propped_decks(a As String, b As String)
+    <InlineData("spanType = 2", "span2 = 3.0", "")>
+    <InlineData("spanType = 2", "span2 = 3.0", "iem_flag = True")>
+    <InlineData("spanType = 2", "span2 = 2.4", "")>
+    <InlineData("spanType = 3", "span2 = 3.0", "")>
+    <InlineData("deck_Prop = 1", "propWidth = 100", "")>
+    Public Sub Construction_stage_of_continuous_and_propped_decks(a As String, b As String, c As String)
         Dim oneSpan = Host.Load("bs_slab.txt")
         Assert.True(oneSpan.printCS())
         Dim singleMap As Single = oneSpan.cs_Map
-        Dim p = Host.Load("bs_slab.txt", a, b)
+        Dim p = Host.Load("bs_slab.txt", a, b, c)
         Assert.True(p.printCS())
         Assert.Equal(0, p.Error_Code)
         Assert.InRange(p.cs_Map, 0.1 * singleMap, 0.9 * singleMap)
