@@ -55,10 +55,7 @@ Public Class BS5950Tests
 
     <Fact>
     Public Sub Deep_deck_and_minimum_reinforcement()
-        Dim p = Host.Load("bs_slab.txt", "typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
-                          "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000",
-                          "deck_MrP = 55", "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7",
-                          "supwidth = 200", "bar_dia = 16", "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100")
+        Dim p = Host.Load("bs_slab.txt", Host.DeepDeck)
         Assert.True(p.analyse())
         Assert.True(p.ns_Vr > 60)
         Assert.InRange(p.ufs_ns, 0.1, 1)

@@ -78,10 +78,7 @@ Public Class EurocodeTests
 
     <Fact>
     Public Sub Deep_deck_with_bars()
-        Dim p = Host.Load("ec_slab.txt", "typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
-                          "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000",
-                          "deck_MrP = 55", "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7",
-                          "supwidth = 200", "bar_dia = 16", "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100")
+        Dim p = Host.Load("ec_slab.txt", Host.DeepDeck)
         Assert.True(p.analyse())
         Assert.Equal(0, p.Error_Code)
         ' The deck's web resistance adds to the concrete shear resistance.

@@ -1,10 +1,5 @@
 Public Class FireTests
 
-    Private Shared ReadOnly DeepDeck() As String = {"typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
-        "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000", "deck_MrP = 55",
-        "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7", "supwidth = 200", "bar_dia = 16",
-        "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100"}
-
     <Fact>
     Public Sub Shallow_deck_mesh_fire_BS_hand_check()
         Dim p = Host.Load("bs_slab.txt")
@@ -40,7 +35,7 @@ Public Class FireTests
     <InlineData("deck_h = 225", "conType = 2")>
     <InlineData("deck_h = 210", "conType = 1")>
     Public Sub Deep_deck_fire_tables(depth As String, support As String)
-        Dim p = Host.Load("ec_slab.txt", DeepDeck.Concat({depth, support}).ToArray())
+        Dim p = Host.Load("ec_slab.txt", Host.DeepDeck.Concat({depth, support}).ToArray())
         Assert.True(p.analyse())
         Assert.Equal(0, p.Error_Code)
         Assert.True(p.fire_Msag > 0)

@@ -3,6 +3,12 @@ Imports Engine = PRISAVIA.PRISAVIA_DLL.PRISAVIA
 ' Drives the engine as the host example does, from the shipped example input files.
 Friend Module Host
 
+    ' A 225 mm deep deck under a 315 mm slab, 5.7 m span with one prop and a 16 mm bar per rib.
+    Public ReadOnly DeepDeck() As String = {"typeofdeck = 0", "deck_h = 225", "deck_st = 600", "deck_wcr = 400", "deck_wtr = 120", "deck_t = 1.25",
+        "deck_ap = 2600", "deck_ape = 2500", "deck_yp = 110", "deck_PNA = 110", "deck_Ix = 21000000", "Ixh = 19000000", "deck_MrP = 55",
+        "deck_MrN = 45", "deck_Pw = 60", "deck_bearingW = 150", "slab_h = 315", "span = 5.7", "span1 = 5.7", "supwidth = 200", "bar_dia = 16",
+        "bar_py = 500", "bar_yr = 70", "deck_Prop = 1", "propWidth = 100"}
+
     Function Load(file As String, ParamArray extra() As String) As Engine
         Dim engine As New Engine
         Dim path = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "example", file)
