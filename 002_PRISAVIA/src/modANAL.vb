@@ -926,8 +926,6 @@ ErrorHandler:
         Else
             rel_slab_moment_array = New ArrayList
             slab_use_PIM_results = New lorvara_cls_utils
-            ' The fire combination in runPIMethod uses Fire.Leff as the span, so Fire.Leff must
-            ' already be set above. The call also records Fire.total_UDL.
             ' The fibre analysis reads the fire load as Fire.SLW + FIL, with the imposed loads
             ' taken at psi1 as in the fire combination.
             FIL1 = Europsf.psi1 * Fire.Pro * lLoad.ilo
@@ -935,6 +933,8 @@ ErrorHandler:
             FIL = FIL1 + FIL2
             SLW = lLoad.dld + lLoad.dlc_SuperPonding + lLoad.reinft + lLoad.scs + lLoad.sfi + lLoad.ssd
             Fire.SLW = SLW
+            ' The fire combination in runPIMethod uses Fire.Leff as the span, so Fire.Leff must
+            ' already be set above. The call also records Fire.total_UDL.
             Call runPIMethod(SlabTypes.en_load_combination.fire, slab_res3, udlT, rel_slab_moment_array, rel_slab_moment_array, rel_slab_moment_array, udlT, udlT)
             Fire.Ma = slab_use_PIM_results.get_maximum_of_arrayList(slab_res3.M_des)
         End If

@@ -3147,7 +3147,7 @@ Namespace PRISAVIA_DLL
             out_Max_Stat = Max_Stat
         End Get
         Set(ByVal Value As Single)
-            Max_Stat = Value
+            lout_Max_Stat = Value
         End Set
     End Property
 
@@ -3157,7 +3157,7 @@ Namespace PRISAVIA_DLL
             out_Fire_Span1 = Fire.Span1
         End Get
         Set(ByVal Value As Single)
-            Fire.Span1 = Value
+            lout_Fire_Span1 = Value
         End Set
     End Property
 
@@ -3167,7 +3167,7 @@ Namespace PRISAVIA_DLL
             out_Fire_Span2 = Fire.Span2
         End Get
         Set(ByVal Value As Single)
-            Fire.Span2 = Value
+            lout_Fire_Span2 = Value
         End Set
     End Property
 
@@ -3178,7 +3178,7 @@ Namespace PRISAVIA_DLL
             If Not Fire.Force Is Nothing Then out_Fire_Force = Fire.Force(Bond_Stat)
         End Get
         Set(ByVal Value As Single)
-            Fire.Force(Bond_Stat) = Value
+            lout_Fire_Force = Value
         End Set
     End Property
 
@@ -3189,7 +3189,7 @@ Namespace PRISAVIA_DLL
             If Not Fire.FBond Is Nothing Then out_Fire_FBond = Fire.FBond(Bond_Stat)
         End Get
         Set(ByVal Value As Single)
-            Fire.FBond(Bond_Stat) = Value
+            lout_Fire_FBond = Value
         End Set
     End Property
 
@@ -3199,7 +3199,7 @@ Namespace PRISAVIA_DLL
             out_Fire_UF_bond = Fire.UF_bond
         End Get
         Set(ByVal Value As Single)
-            Fire.UF_bond = Value
+            lout_Fire_UF_bond = Value
         End Set
     End Property
 
@@ -3210,7 +3210,7 @@ Namespace PRISAVIA_DLL
             If Not Fire.Adj_mom Is Nothing Then out_Fire_Adj_mom = Fire.Adj_mom(Max_Stat)
         End Get
         Set(ByVal Value As Single)
-            Fire.Adj_mom(Max_Stat) = Value
+            lout_Fire_Adj_mom = Value
         End Set
     End Property
 
@@ -3229,7 +3229,7 @@ Namespace PRISAVIA_DLL
             out_Slabdata_Frequency = Slab.Frequency
         End Get
         Set(ByVal Value As Single)
-            Slab.Frequency = Value
+            lout_Slabdata_Frequency = Value
         End Set
     End Property
 
@@ -3239,7 +3239,7 @@ Namespace PRISAVIA_DLL
             out_Bond_Stat = Bond_Stat
         End Get
         Set(ByVal Value As Single)
-            Bond_Stat = Value
+            lout_Bond_Stat = Value
         End Set
     End Property
 
@@ -3249,7 +3249,7 @@ Namespace PRISAVIA_DLL
             out_sigma_sag_sls = CS.sigma_sag_sls
         End Get
         Set(ByVal Value As Single)
-            CS.sigma_sag_sls = Value
+            lout_sigma_sag_sls = Value
         End Set
     End Property
 
@@ -3259,7 +3259,7 @@ Namespace PRISAVIA_DLL
             out_sigma_hog_sls = CS.sigma_hog_sls
         End Get
         Set(ByVal Value As Single)
-            CS.sigma_hog_sls = Value
+            lout_sigma_hog_sls = Value
         End Set
     End Property
 
