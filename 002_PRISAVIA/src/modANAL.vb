@@ -315,6 +315,9 @@ Partial Public Module modANAL
             End If
         End If
 
+        ' The governing ratio of the construction, normal, deflection and fire checks.
+        ufs.MAX = Math.Max(Math.Max(ufs.cs, ufs.ns), Math.Max(ufs.def, ufs.Fire))
+
         ' This point is reached only when no check has left early. Any error code still set here
         ' marks FAIL.
         If lError_Code <> 0 Then GoTo ErrorHandler

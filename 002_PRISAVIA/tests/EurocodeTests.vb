@@ -35,6 +35,7 @@ Public Class EurocodeTests
         Assert.InRange(p.ufs_ns, 0.1, 1)
         Assert.InRange(p.ufs_def, 0.1, 1)
         Assert.InRange(p.ufs_Fire, 0.1, 1)
+        Assert.Equal({p.ufs_cs, p.ufs_ns, p.ufs_def, p.ufs_Fire}.Max(), p.ufs_MAX)
         ' Natural frequency from the dynamic deflection, 18/sqrt(mm).
         Host.Near(18 / Math.Sqrt(p.ns_defD), p.out_Slabdata_Frequency, 0.0001)
     End Sub
