@@ -103,6 +103,9 @@ Public Class EurocodeTests
         Assert.Equal(1500.0F, x0(2))
         Assert.InRange(p.ns_Map, 14.0, 40.0)
         Assert.False(Single.IsNaN(p.ns_Va))
+        ' The concentrated loads are checked for punching shear.
+        Assert.InRange(p.ufs_pp, 0.01, 1)
+        Assert.NotEqual("", p.punch_failLoad)
     End Sub
 
     <Fact>
