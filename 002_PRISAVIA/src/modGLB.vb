@@ -268,7 +268,6 @@ Module modGLB
     End Enum
     Enum reinforcement_type
         rtFibre = 0
-        rtMesh = 1
     End Enum
     Enum design_code
         BS5950 = 0
