@@ -95,8 +95,8 @@ Public Class lorvara_IEM_method
             ' same formula and floor as calcDoubleEqual_iterative.
             Dim EIh(3) As Double
             For Each s As Integer In unk
-                Dim Vs As Double = Math.Max(Math.Abs(-V0(s - 1)(nint) + (Ms(s) - Ms(s - 1)) / L(s - 1)), _
-                                            Math.Abs(-V0(s)(0) + (Ms(s + 1) - Ms(s)) / L(s)))
+                Dim Vs As Double = Math.Max(Math.Abs(Vh(V0(s - 1)(nint), Ms(s - 1), Ms(s), L(s - 1))), _
+                                            Math.Abs(Vh(V0(s)(0), Ms(s), Ms(s + 1), L(s))))
                 Dim factor As Double = EIhog_k
                 If FvRd > 0 Then factor = factor + EIhog_m * Vs / FvRd
                 EIh(s) = EIhog_noshear * Math.Max(factor, 0.001)
@@ -150,7 +150,7 @@ Public Class lorvara_IEM_method
                     Dim i As Integer = j * NREF
                     Dim idx As Integer = 1 + k * NPS + j
                     SBMsag(idx) = Mh(M0(k)(i), Ms(k), Ms(k + 1), i / nint)
-                    Vi_1(idx) = -V0(k)(i) + (Ms(k + 1) - Ms(k)) / L(k)
+                    Vi_1(idx) = Vh(V0(k)(i), Ms(k), Ms(k + 1), L(k))
                     Xind(idx) = y(i) - y(nint) * i / nint
                 Next
             End If
@@ -176,6 +176,11 @@ Public Class lorvara_IEM_method
     ' Hogging-positive moment in a span at relative position xi.
     Private Function Mh(ByVal M0 As Double, ByVal Mleft As Double, ByVal Mright As Double, ByVal xi As Double) As Double
         Return -M0 + Mleft * (1 - xi) + Mright * xi
+    End Function
+
+    ' Shear (the slope of the hogging-positive moment) in a span of length L.
+    Private Function Vh(ByVal V0 As Double, ByVal Mleft As Double, ByVal Mright As Double, ByVal L As Double) As Double
+        Return -V0 + (Mright - Mleft) / L
     End Function
 
     ' Unit hogging diagram of support s over span k at relative position xi.
