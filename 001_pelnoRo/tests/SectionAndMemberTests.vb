@@ -50,10 +50,11 @@ Public Class SectionAndMemberTests
     <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_compression, 33.0, 0.0, en_EC_SectClassification_Class.CLASS3)>
     <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_bending_and_compression, 60.0, 0.5, en_EC_SectClassification_Class.CLASS2)>
     <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_bending_and_compression, 40.0, 1.0, en_EC_SectClassification_Class.CLASS3)>
-    <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_bending, 1.0, 0.0, en_EC_SectClassification_Class.none)>
+    <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_bending, 60.0, 0.0, en_EC_SectClassification_Class.CLASS2)>
+    <InlineData(en_EC_SectClassification_SectPartType.Internal_compression_parts, en_EC_SectClassification_Part.Part_subject_to_bending, 110.0, 0.0, en_EC_SectClassification_Class.CLASS4)>
     Public Sub Classify_limits_at_fy355(part As en_EC_SectClassification_SectPartType, kind As en_EC_SectClassification_Part, ct As Double, alpha As Double, expected As en_EC_SectClassification_Class)
         ' epsilon = 0.8136: outstand 7.32/8.14/11.39; compression 26.8/30.9/34.2;
-        ' bending and compression alpha 0.5 gives 58.6/67.5, alpha 1 gives 26.9/30.9.
+        ' bending and compression alpha 0.5 gives 58.6/67.5, alpha 1 gives 26.9/30.9; bending 58.6/67.5/100.9.
         Dim cls As en_EC_SectClassification_Class
         sc.Classify(part, kind, ct, 1, alpha, 355, cls, strix)
         Assert.Equal(expected, cls)
@@ -69,10 +70,10 @@ Public Class SectionAndMemberTests
         Near(137500000.0, MRd, 0.001)
         Near(100 / 137.5, UF, 0.000001)
         Assert.Equal(6, outData.Count)
-        ' VEd = 0.75 VcRd: rho = 0.5 halves fy.
+        ' VEd = 0.75 VcRd: rho = (1.5 - 1)² = 0.25 takes a quarter off fy.
         sc.BendingMomentCheck(en_EC_SectClassification_Class.CLASS3, 500000, 400000, 0, 275, 1, 0, MRd, UF, strix, en_EC_SectionShape.IorH, 0.75 * 352472.33934, 5000, 300, 150, 150, 10, 6, 8, 0, 0, VcRd, UFs, high, outData)
         Assert.True(high)
-        Near(55000000.0, MRd, 0.01)
+        Near(82500000.0, MRd, 0.01)
     End Sub
 
     <Fact>
@@ -82,10 +83,13 @@ Public Class SectionAndMemberTests
         ' r is replaced by 1.25 tf: Av = 3000 - 500 - 500 + (5 + 6.25)*5 = 2056.25
         Assert.Equal(6.25, CDbl(outData(5)))
         Near(2056.25 * 355 / Math.Sqrt(3), VcRd, 0.001)
-        VcRd = 12345
-        sc.ShearCheck(en_EC_SectClassification_Class.CLASS3, en_EC_SectionShape.IorH, 1000, 5000, 300, 150, 150, 10, 6, 8, 0, 0, 275, 1, VcRd, UF, strix, outData)
-        Assert.Equal(12345.0, VcRd)
-        Near(1000 / 12345.0, UF, 0.0000001)
+        ' IPE 300, S355, Class 3: Av = 2566.97, VcRd = 526.1 kN; M_Rd = Wel fy = 197.8 kNm.
+        Dim MRd, UFs As Double, high As Boolean
+        VcRd = 0
+        sc.BendingMomentCheck(en_EC_SectClassification_Class.CLASS3, 628400, 557100, 0, 355, 1, 150000000.0, MRd, UF, strix, en_EC_SectionShape.IorH, 100000, 5380, 300, 150, 150, 10.7, 7.1, 15, 0, 0, VcRd, UFs, high, outData)
+        Near(526124.49, VcRd, 0.01)
+        Near(197770500.0, MRd, 0.01)
+        Near(0.75845488, UF, 0.000001)
     End Sub
 
     <Fact>
@@ -121,6 +125,10 @@ Public Class SectionAndMemberTests
         mc.CalcLTBProperties(en_EC_LoadType.UDL_only, en_EC_Mcr_section_type.general_formula, en_EC_SectionShape.IorH, en_EC_SectClassification_Class.CLASS1,
                              0.001, 0.0008, 0, 355000000.0, 0.3, 0.01, 0.006, 0.15, 0.15, 210000000000.0, 0.00001, 6, 0.0000001, 81000000000.0, 0.0000005, 1, 0, Mb, Mcr, strix, outData)
         Near(182463.025, Mcr, 0.01)
+        ' A stocky 0.5 m member: chi_LT is capped at 1.0, so Mb = Wpl fy.
+        mc.CalcLTBProperties(en_EC_LoadType.UDL_only, en_EC_Mcr_section_type.general_formula, en_EC_SectionShape.IorH, en_EC_SectClassification_Class.CLASS1,
+                             0.001, 0.0008, 0, 355000000.0, 0.3, 0.01, 0.006, 0.15, 0.15, 210000000000.0, 0.00001, 0.5, 0.0000001, 81000000000.0, 0.0000005, 1, 0, Mb, Mcr, strix, outData)
+        Near(355000.0, Mb, 0.001)
         mc.CalcLTBProperties(en_EC_LoadType.none, en_EC_Mcr_section_type.closed_section, en_EC_SectionShape.IorH, en_EC_SectClassification_Class.CLASS1,
                              0.001, 0.0008, 0, 355000000.0, 0.3, 0.01, 0.006, 0.15, 0.15, 210000000000.0, 0.00001, 6, 0.0000001, 81000000000.0, 0.0000005, 1, 0, Mb, Mcr, strix, outData)
         Assert.Equal(0.0, Mcr)
@@ -166,7 +174,8 @@ Public Class SectionAndMemberTests
         Dim b1, b2, UF, ratio As Double
         mc.CalcTransverseReinforcementRatio(8, 12, 30000000.0, 500000000.0, 355000000.0, 0, 1.15, 1.5, 0.13, 3, 3, 6, b1, b2, UF, ratio, strix, outData)
         Near(0.00063357258, ratio, 0.0000000001)
-        Near(0.88692943, UF, 0.000001)
+        ' nu = 0.6 (1 - 30/250) = 0.528
+        Near(1.00787435, UF, 0.000001)
         Near(0.00087635609, CDbl(outData(0)), 0.0000000001)
     End Sub
 

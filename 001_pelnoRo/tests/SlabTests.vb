@@ -70,6 +70,9 @@ Public Class SlabTests
         Near(178.402143, fbv, 0.000001)
         Near(56.9554786, VbRd, 0.000001)
         Near(0.5, UF, 0.00001)
+        ' Stiffened web, lambda_w = 1.6950 > 0.83: fbv = 0.48*350/lambda_w
+        ss.EC_CS_slab_Shear_resist_Cross_section(50, 60, 300, 0.5, 70, 1, 28.4777, 350, 210000, en_EC_metal_sheet_stiffening_at_support.web_with_stiffening_at_support, fbv, VbRd, UF, strix, rslt)
+        Near(99.1123017, fbv, 0.000001)
     End Sub
 
     <Fact>
@@ -89,6 +92,10 @@ Public Class SlabTests
         Near(16569.6262, Rcalc, 0.001)
         Assert.Equal(Rcalc, Pw)
         Assert.False(fail)
+        ' Two spans, beta_V = 0.25: l_a = (0.1 + 0.01)/2 = 0.055 between s_s and 10 mm.
+        Pw = 0
+        ss.EC_CS_slab_crushing_crippling_buckling_resist_Cross_section(10000, 5000, 3000, 0.003, 0.0009, 0.15, 0.05, 1, 2, 0, Pw, 0.05, 70, 0.1, 350000000.0, 210000000000.0, Rcalc, Rtest, fail, reason, UFc, UFt, strix)
+        Near(54772.69996, Rcalc, 0.001)
         Pw = 5000
         ss.EC_CS_slab_crushing_crippling_buckling_resist_Cross_section(10000, 6000, 4000, 0.003, 0.0009, 0.15, 0.05, 1, 1, 0, Pw, 0.05, 40, 0.1, 350000000.0, 210000000000.0, Rcalc, Rtest, fail, reason, UFc, UFt, strix)
         Assert.True(fail)

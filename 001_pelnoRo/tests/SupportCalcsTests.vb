@@ -108,7 +108,8 @@ Public Class SupportCalcsTests
         Near(9.2, b.results_M(1), 0.000001)
         Near(7.2, b.results_M(3), 0.000001)
         Near(9.2, b.results_V(0), 0.000001)
-        Near(-0.8, b.results_V(1), 0.000001)
+        ' The mean of the shear either side of a loaded node: 9.2 - 10/2.
+        Near(4.2, b.results_V(1), 0.000001)
         Near(-4.8, b.results_V(4), 0.000001)
         Near(0.010714286, b.results_deflection(2), 0.000000001)
         Near(9.2, b.results_shear_diagram_area, 0.000001)

@@ -129,6 +129,9 @@ Public Class EurocodeTests
         Assert.Equal(3.0F, p.Position(11))
         Host.Near(-p.ns_Map, p.tM(6), 0.001)
         Host.Near(p.ns_Va, p.tV(1), 0.001)
+        ' The shear at the centroids is the UDL shear: zero at mid-span, antisymmetric about it.
+        Assert.InRange(p.tV(6), -0.001F, 0.001F)
+        Host.Near(-p.tV(10), p.tV(2), 0.0001)
         Assert.True(p.DefT(6) < 0)
         Assert.Equal(0.0F, p.tM(12))
         Assert.Equal(-2147219494, p.Error_Code)

@@ -704,7 +704,7 @@ Namespace lorvaraEurocodeLibrary
             '-------------------------------------------------------------------------------------------------------------------------
 
             fi_LT = 0.5 * (1 + alpha * (lambda_LT_dash - 0.2) + lambda_LT_dash ^ 2)
-            chi_LT = 1 / (fi_LT + Math.Sqrt(fi_LT ^ 2 - lambda_LT_dash ^ 2))
+            chi_LT = Math.Min(1.0, 1 / (fi_LT + Math.Sqrt(fi_LT ^ 2 - lambda_LT_dash ^ 2)))
 
             strix = strix & vbLf
             strix = strix & "***  Chi_LT Reduction factor:" & vbLf
@@ -817,9 +817,9 @@ Namespace lorvaraEurocodeLibrary
             '----------------------------------------------------------
             ' maximum compressive strength factor
             ' EC1994-1-1: 6.2.4.3; (6.42)
-            ' EC1992-1-1: 3.1.6.(2); eq.(3.15)
+            ' EC1992-1-1: 6.2.4(4); eq.(6.6N), fck in N/mm2
             '----------------------------------------------------------
-            Dim nlt As Double = 0.6 * (1 - (Math.Sqrt(235000000.0 / fy)) / 250000000.0)
+            Dim nlt As Double = 0.6 * (1 - fck / 1000000.0 / 250)
 
             '----------------------------------------------------------
             ' Resistance of concrete compression struts

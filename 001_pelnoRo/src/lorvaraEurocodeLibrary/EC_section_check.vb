@@ -353,8 +353,7 @@ Public Class EC_section_check
     Sub Classify(ByVal SectPartType As beam.types.en_EC_SectClassification_SectPartType, ByVal SectPart As beam.types.en_EC_SectClassification_Part, ByVal c As Double, ByVal t As Double, ByVal alpha As Double, ByVal fy As Double, ByRef sectClass As beam.types.en_EC_SectClassification_Class, ByRef strix As String) Implements ISection.Classify
         Rem  Table 5.2 — Maximum width-to-thickness ratios for compression elements
         Dim epsilon = Math.Sqrt(235 / fy) 'reference yield strength
-        ' The class stays none for an unlisted part type and for a part subject to bending, whose
-        ' branch sets nothing.
+        ' The class stays none for an unlisted part type.
         sectClass = beam.types.en_EC_SectClassification_Class.none
         Select Case SectPartType
             Case beam.types.en_EC_SectClassification_SectPartType.Outstand_Flanges 'Outstand flanges
@@ -407,7 +406,15 @@ Public Class EC_section_check
                         End If
 
                     Case beam.types.en_EC_SectClassification_Part.Part_subject_to_bending
-
+                        If c / t <= 72 * epsilon Then
+                            sectClass = beam.types.en_EC_SectClassification_Class.CLASS1
+                        ElseIf c / t <= 83 * epsilon Then
+                            sectClass = beam.types.en_EC_SectClassification_Class.CLASS2
+                        ElseIf c / t <= 124 * epsilon Then
+                            sectClass = beam.types.en_EC_SectClassification_Class.CLASS3
+                        Else
+                            sectClass = beam.types.en_EC_SectClassification_Class.CLASS4
+                        End If
                 End Select
 
         End Select
@@ -459,7 +466,7 @@ Public Class EC_section_check
         Rem Bending Moment Resistance accounting for Shear
         If UFshear > 0.5 Then
             isHighShear = True
-            rho = 2 * VEd / VcRd - 1
+            rho = (2 * VEd / VcRd - 1) ^ 2
             fy = (1 - rho) * fy
         End If
 
@@ -510,15 +517,13 @@ Public Class EC_section_check
         End Select
 
         Dim VplRd As Double
-        ' Class 3 and 4 set nothing, so VcRd keeps the value the caller passed ByRef and VplRd
+        ' Class 4 sets nothing, so VcRd keeps the value the caller passed ByRef and VplRd
         ' stays at zero.
         Select Case SectClass
-            Case beam.types.en_EC_SectClassification_Class.CLASS1, beam.types.en_EC_SectClassification_Class.CLASS2
+            Case beam.types.en_EC_SectClassification_Class.CLASS1, beam.types.en_EC_SectClassification_Class.CLASS2, beam.types.en_EC_SectClassification_Class.CLASS3
                 ' Example: Av 2220, fy 275, gamma_M 1.0 gives 2220 * 158.77 = about 352470.
                 VplRd = Av * (fy / Math.Sqrt(3)) / gamma_M
                 VcRd = VplRd 'Formula 6.18
-            Case beam.types.en_EC_SectClassification_Class.CLASS3
-
             Case beam.types.en_EC_SectClassification_Class.CLASS4
 
         End Select

@@ -53,12 +53,11 @@ Namespace lorvaraEurocodeLibrary
             V_bRd = Double.NaN
 
             'determination of f_bv
+            ' Web slenderness, the same for both web types. For example, sw/t = 100, fyb = 350e6
+            ' and E = 210e9 give about 1.41, which falls in the last unstiffened branch.
+            lambda_w = 0.346 * (sw / t) * Sqrt(fyb / E)
             Select Case web_stiffening_type
                 Case pelnoRo.lorvaraEurocodeTypes.slab.types.en_EC_metal_sheet_stiffening_at_support.web_without_stiffening
-
-                    ' Web slenderness for an unstiffened web. For example, sw/t = 100, fyb = 350e6
-                    ' and E = 210e9 give about 1.41, which falls in the last branch.
-                    lambda_w = 0.346 * (sw / t) * Sqrt(fyb / E)
                     If lambda_w <= 0.83 Then
                         fbv = 0.58 * fyb
                     ElseIf lambda_w > 0.83 And lambda_w < 1.4 Then
@@ -67,7 +66,11 @@ Namespace lorvaraEurocodeLibrary
                         fbv = 0.67 * fyb / lambda_w ^ 2
                     End If
                 Case pelnoRo.lorvaraEurocodeTypes.slab.types.en_EC_metal_sheet_stiffening_at_support.web_with_stiffening_at_support
-
+                    If lambda_w <= 0.83 Then
+                        fbv = 0.58 * fyb
+                    Else
+                        fbv = 0.48 * fyb / lambda_w
+                    End If
             End Select
 
             'determination of V_bRd
@@ -493,8 +496,8 @@ Namespace lorvaraEurocodeLibrary
                 ElseIf beta_V >= 0.3 Then
                     l_a = 0.01
                 Else
-                    Dim lookup1() As Double = {0.2}
-                    Dim lookup2() As Double = {0.3}
+                    Dim lookup1() As Double = {0.2, 0.3}
+                    Dim lookup2() As Double = {ss, 0.01}
                     utiliObj.SimpleInterpolation(beta_V, lookup1, lookup2, l_a)
                 End If
             End If

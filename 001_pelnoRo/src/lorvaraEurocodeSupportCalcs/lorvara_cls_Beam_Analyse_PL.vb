@@ -43,7 +43,7 @@ Public Class lorvara_cls_Beam_Analyse_PL
         End If
         Dim L As Double = span
         Dim EI As Double = YoungMod * Imajor
-        Dim x(n - 1), P(n - 1) As Double
+        Dim x(n - 1), P(n - 1), Vr(n - 1) As Double
         Dim Ra As Double = 0
         For i As Integer = 0 To n - 1
             x(i) = CDbl(node_coordinates(i))
@@ -56,7 +56,8 @@ Public Class lorvara_cls_Beam_Analyse_PL
         m_defl = New ArrayList
         Dim Vcum As Double = Ra
         For i As Integer = 0 To n - 1
-            ' Moment is sagging positive; shear is taken just to the right of node i.
+            ' Moment is sagging positive; shear is the mean of the shear just left and just right
+            ' of node i, the exact UDL shear at an element centroid.
             Dim M As Double = Ra * x(i)
             Dim d As Double = 0.0
             For j As Integer = 0 To n - 1
@@ -72,15 +73,17 @@ Public Class lorvara_cls_Beam_Analyse_PL
                 End If
             Next
             Vcum = Vcum - P(i)
+            Vr(i) = Vcum
             m_M.Add(M)
-            m_V.Add(Vcum)
+            m_V.Add(Vcum + P(i) / 2)
             m_defl.Add(d)
         Next
 
-        ' Area of the shear diagram from the left support to the point of zero shear.
+        ' Area of the shear diagram from the left support to the point of zero shear, worked
+        ' from the shear just right of each node.
         m_area = 0
         For i As Integer = 0 To n - 2
-            m_area = m_area + Math.Max(CDbl(m_V(i)), 0.0) * (x(i + 1) - x(i))
+            m_area = m_area + Math.Max(Vr(i), 0.0) * (x(i + 1) - x(i))
         Next
     End Sub
 
