@@ -255,7 +255,8 @@ Partial Public Module modANAL
                     Call calcNSLeff(SPAN, SupWidth, typeofdeck, Deck.bearingW, Slab.h, Deck.yp, EffectiveLength, ClearSpanNS)
                     Slab.Leff = EffectiveLength
                     Slab.clearSpan = ClearSpanNS
-                    Dim EL As Single = Slab.Leff
+                    ' The prop reactions are those of equal bays, as in the construction stage.
+                    Dim EL As Single = SPAN / (Deck.Prop + 1)
                     ' The construction-stage deflection feeds getPropForces. CS.Vpr, set from
                     ' lambda_c below, later drives the prop-removal deflection in
                     ' calcPIMdeflection.
@@ -311,7 +312,7 @@ Partial Public Module modANAL
 
                 ' chkFire overwrites clearSpan with SPAN − SupWidth/1000.
                 Call chkFire(FAIL, FIL1, FIL2, SLW, clearSpan, rslt_pim.slab_res6_fire)
-                If lError_Code <> 0 Then Exit Sub
+                If lError_Code <> 0 Then GoTo ErrorHandler
             End If
         End If
 
@@ -909,11 +910,11 @@ ErrorHandler:
             medianCorrectionA = 1
         End If
 
+        Fire.ilo = lLoad.ilo
+        Fire.ilp = lLoad.ilp
         If curProject.icode = design_code.BS5950 Then
             'BS5950 loads for the fire condition
             FIL1 = UKpsf.Fire * Fire.Pro * lLoad.ilo
-            Fire.ilo = lLoad.ilo
-            Fire.ilp = lLoad.ilp
             ' The first part of the imposed load is scaled by the fire factor. The rest of the
             ' occupancy load and the partition load are taken unfactored.
             FIL2 = (1 - Fire.Pro) * lLoad.ilo + lLoad.ilp
@@ -936,6 +937,7 @@ ErrorHandler:
             FIL = FIL1 + FIL2
             SLW = lLoad.dld + lLoad.dlc_SuperPonding + lLoad.reinft + lLoad.scs + lLoad.sfi + lLoad.ssd
             Fire.SLW = SLW
+            Fire.FIL2 = FIL2
             ' The fire combination in runPIMethod uses Fire.Leff as the span, so Fire.Leff must
             ' already be set above. The call also records Fire.total_UDL.
             Call runPIMethod(SlabTypes.en_load_combination.fire, slab_res3, udlT, rel_slab_moment_array, rel_slab_moment_array, rel_slab_moment_array, udlT, udlT)
@@ -1135,6 +1137,7 @@ ErrorHandler:
                         ufs_MrAa = MAX(Fire.UF1, Fire.UF2)
                     End If
                 End If
+                FibreBondUnityFactor = Fire.UF_bond
                 If Bar.dia = 0 Then
                     ufs.mm = ufs_MrAa
                     Out_fibre = True

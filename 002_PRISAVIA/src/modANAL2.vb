@@ -598,6 +598,9 @@ Public Module modANAL2
             VaSLSMaxHog = Math.Abs(VaSLSMaxHog) / 1000
             VaSLS = Math.Abs(VaSLS) / 1000
             ManSLSMaxReac = Math.Abs(ManSLSMaxReac) / 1000
+            ' chkBM reads the unredistributed hogging moment of the governing case for unequal spans.
+            Dim man_case As Integer
+            CS.Man = Math.Abs(cutils.MAX5(man_case, Man_1, Man_2, Man_3, Man_4, Man_5)) / 1000
 
             'unequal spans - uplift at the end support
             If calc_unequal Then

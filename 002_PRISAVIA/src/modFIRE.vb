@@ -1240,7 +1240,6 @@ find_plot:
         End If
 
         FibreShearBondCapacity = FBond_Lim
-        FibreBondUnityFactor = Fire.UF_bond
 
     End Sub
     '*********************************************************************************************

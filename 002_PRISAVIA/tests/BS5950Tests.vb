@@ -32,13 +32,16 @@ Public Class BS5950Tests
 
     <Fact>
     Public Sub Normal_stage_with_a_point_load()
-        Dim p = Host.Load("bs_slab.txt", "addPointLoad 3 4 100 50 1500 200")
+        Dim p = Host.Load("bs_slab.txt", "addPointLoad 3 4 100 50 1500 200", "deck_Prop = 1", "propWidth = 100")
         Assert.True(p.analyse())
         ' The factored point load at midspan adds to the UDL moment.
         Assert.True(p.ns_Map > p.ns_udlT * 9 / 8 + 1)
         Assert.True(p.CalcGraphics(7))
         Host.Near(p.ns_Map, -p.tM(4), 0.01)
         Assert.Equal(1.5F, p.Position(4))
+        ' The deflection curves add up: zero at the support, the sum of the three at mid-span.
+        Assert.Equal(0.0F, p.DefT(1))
+        Host.Near(-(p.ns_def + p.ns_defA + p.ns_defpr), p.DefT(4), 0.0001)
     End Sub
 
     <Fact>

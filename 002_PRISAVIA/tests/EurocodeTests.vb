@@ -54,6 +54,8 @@ Public Class EurocodeTests
         Assert.Equal(0, p.Error_Code)
         Assert.InRange(p.cs_Map, 0.5 * singleMap, 0.95 * singleMap)
         Assert.True(p.ufs_ee > 0)
+        ' The unredistributed hogging moment of the governing case, which chkBM reads for unequal spans.
+        Assert.True(p.cs_Man > 0)
     End Sub
 
     <Fact>
@@ -75,6 +77,8 @@ Public Class EurocodeTests
         ' Two 1.5 m bays: about a quarter of the unpropped moment.
         Assert.InRange(p.cs_Map, 1.0, 2.0)
         Assert.True(p.ns_defpr > 0)
+        ' The two-span interior reaction 1.25 w L of a 1.5 m bay under the unfactored loads.
+        Host.Near(1.25 * (p.lLoad_dlc + p.lLoad_reinft + p.lLoad_dld) * 1.5, p.cs_Vpr, 0.0001)
     End Sub
 
     <Fact>

@@ -44,8 +44,11 @@ Public Class FireTests
 
     <Fact>
     Public Sub Fibre_slab_with_fire_data()
-        Dim p = Host.Load("fibre_slab.txt")
+        Dim p = Host.Load("fibre_slab.txt", "span2 = 2.4")
         Assert.True(p.analyse())
+        ' The fire combination's imposed loads, taken at psi1 = 0.5.
+        Assert.Equal({3.5F, 1.0F}, {p.Fire_ilo, p.Fire_ilp})
+        Host.Near(0.5 * (3.5 + 1.0), p.fire_FIL1 + p.fire_FIL2, 0.0001)
         Assert.Equal(0, p.Error_Code)
         Assert.Equal(9999800.0F, p.Max_mom)
         Assert.Equal(-7999900.0F, p.Min_mom)
@@ -56,6 +59,7 @@ Public Class FireTests
         Assert.Equal(2900.0F, p.out_Fire_Span1)
         Host.Near(p.FibreMaxSpanMom, p.out_Fire_Adj_mom / 1000000.0, 0.0001)
         Assert.Equal(p.FibreForceinSteelDeck, p.out_Fire_Force)
+        Assert.True(p.FibreBondUnityFactor > 0)
         Assert.Equal(p.FibreBondUnityFactor, p.out_Fire_UF_bond)
         ' The fire diagram points run along both spans.
         Assert.True(p.Fire_xi(10) > p.Fire_xi(2))
@@ -65,11 +69,14 @@ Public Class FireTests
     End Sub
 
     <Fact>
-    Public Sub Fibre_slab_without_fibre_data_is_an_error()
+    Public Sub Missing_fire_or_fibre_data_is_an_error()
         Dim p = Host.Load("ec_slab.txt", "slab_reinfType = 0", "fire_prdmax = 120")
         Assert.False(p.analyse())
         Assert.Equal(&H800407D1, p.Error_Code)
         Assert.Equal("Fire fibre data were not supplied.", p.Error_Message)
+        Dim q = Host.Load("ec_slab.txt", "-addFireData")
+        Assert.False(q.analyse())
+        Assert.Equal(-2147219504, q.Error_Code)
     End Sub
 
 End Class

@@ -12,7 +12,8 @@ Friend Module Host
     Function Load(file As String, ParamArray extra() As String) As Engine
         Dim engine As New Engine
         Dim path = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "example", file)
-        For Each line In IO.File.ReadAllLines(path).Concat(extra)
+        ' An extra "-name" drops the file's lines that begin with name.
+        For Each line In IO.File.ReadAllLines(path).Where(Function(l) Not extra.Contains("-" & l.Split(" "c)(0))).Concat(extra)
             Dim words = line.Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
             If line.Contains("=") Then
                 Dim parts = line.Split("="c)

@@ -4433,7 +4433,7 @@ L0:     Error_Code = Err.Number
                 EI = 0.013020833333333334 * span * ((span * 1000) ^ 3)
 
                 For ii = 1 To NumberOfPoints
-                    x = ArrayPositiona(ii)
+                    x = ArrayPositiona(ii - 1)
                     MomDefTemp = -0.041666666666666664 * (2 * span * x ^ 3 - x ^ 4 - span ^ 3 * x) * 1000 ^ 3
                     DeflectionFromPY(ii) = MomDefTemp / EI * NS.defpr ' define = PY * MOMDEF /EI
 
@@ -4447,11 +4447,9 @@ L0:     Error_Code = Err.Number
                     ' Results are read at grid positions from the NS arrays, which are laid out
                     ' along NS.xi rather than along this grid.
                     objclsUlts.SimpleInterpolation(ArrayPositiona(ii - 1), NS.xi, NS.defii, found_len)
-                    found_len = found_len + found_len
+                    DefTa(ii) = found_len + DeflectionFromPY(ii)
                     objclsUlts.SimpleInterpolation(ArrayPositiona(ii - 1), NS.xi, NS.defAi, found_len)
-                    found_len = found_len + found_len
-                    found_len = found_len + DeflectionFromPY(ii)
-                    DefTa(ii) = found_len
+                    DefTa(ii) = DefTa(ii) + found_len
 
                     found_len = 0
                     objclsUlts.SimpleInterpolation(ArrayPositiona(ii - 1), NS.xi, NS.Mi, found_len)
