@@ -69,7 +69,9 @@ Public Class SectionAndMemberTests
         Assert.False(high)
         Near(137500000.0, MRd, 0.001)
         Near(100 / 137.5, UF, 0.000001)
-        Assert.Equal(6, outData.Count)
+        ' The ten shear entries come first, then UFshear.
+        Assert.Equal(16, outData.Count)
+        Assert.Equal(UFs, CDbl(outData(10)))
         ' VEd = 0.75 VcRd: rho = (1.5 - 1)² = 0.25 takes a quarter off fy.
         sc.BendingMomentCheck(en_EC_SectClassification_Class.CLASS3, 500000, 400000, 0, 275, 1, 0, MRd, UF, strix, en_EC_SectionShape.IorH, 0.75 * 352472.33934, 5000, 300, 150, 150, 10, 6, 8, 0, 0, VcRd, UFs, high, outData)
         Assert.True(high)

@@ -60,6 +60,30 @@ Public Class SlabTests
     End Sub
 
     <Fact>
+    Public Sub PIM_short_interval_and_default_load_type()
+        ' A second UDL from 1.4 to 2.9 m sets the element length to 0.15, so the 0.1 m interval
+        ' before the support is one element and the mesh still ends at the span end.
+        Dim seg As New EC_slab_PIM.pim_point_indx
+        ReDim seg.pt(1)
+        seg.pt(0).coord = 1.4 : seg.pt(0).load_value = 2 : seg.pt(0).type = EC_slab_PIM.pim_pttype.ptStart
+        seg.pt(1).coord = 2.9 : seg.pt(1).load_value = 2 : seg.pt(1).type = EC_slab_PIM.pim_pttype.ptEnd
+        seg.load_type = EC_slab_PIM.en_load_type.full_UDL
+        Dim pim = NewPim()
+        Dim udl As New EC_slab_PIM.pim_point_indx
+        ReDim udl.pt(1)
+        udl.pt(1).coord = 3 : udl.pt(0).load_value = 5 : udl.pt(1).load_value = 5
+        udl.load_type = EC_slab_PIM.en_load_type.full_UDL
+        pim.LoadSegments = {udl, seg}
+        Dim r = pim(en_longShearMeth.mk)
+        Near(3.0, r.element_length.Cast(Of Double).Sum(), 0.000000001)
+        Near(3.0, CDbl(r.element_centroid_from_origin(r.element_centroid_from_origin.Count - 2)) + 0.05, 0.000000001)
+        ' A segment whose load type is left at none is taken as a full-width UDL.
+        seg.load_type = EC_slab_PIM.en_load_type.none
+        pim.LoadSegments = {udl, seg}
+        Assert.Equal(r.UF_max, pim(en_longShearMeth.mk).UF_max)
+    End Sub
+
+    <Fact>
     Public Sub CS_moment_and_shear_of_the_deck()
         Dim UF As Double
         ss.EC_CS_slab_Moment_resist_Cross_section(1.0, 4, 3, 8, 10, UF)
@@ -101,6 +125,11 @@ Public Class SlabTests
         Assert.True(fail)
         Assert.Equal(2.0, UFt)
         Assert.Equal(0.0, Rcalc)
+        ' NaN for Pw and coeff means no test value: Pw takes the calculated resistance.
+        Pw = Double.NaN
+        ss.EC_CS_slab_crushing_crippling_buckling_resist_Cross_section(10000, 6000, 4000, 0.003, 0.0009, 0.15, 0.05, 1, 1, Double.NaN, Pw, 0.05, 70, 0.1, 350000000.0, 210000000000.0, Rcalc, Rtest, fail, reason, UFc, UFt, strix)
+        Assert.Equal(-99999.0, Rtest)
+        Near(16569.6262, Pw, 0.001)
     End Sub
 
     <Fact>

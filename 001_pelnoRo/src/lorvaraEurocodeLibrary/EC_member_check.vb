@@ -571,7 +571,7 @@ Namespace lorvaraEurocodeLibrary
             '-----------------------------------------------------------------------
             Dim Mcr As Double = C1 * PI ^ 2 * E * Iz / (L ^ 2)
 
-            Dim Ifc, Ift, psi_f, zj, zg, za As Double
+            Dim Ifc, Ift, psi_f, zj, zg, za, zs As Double
 
             '-----------------------------------------------------------------------
             '  C2 * zj  - 1993-1-1: 183-1 equation
@@ -610,7 +610,7 @@ Namespace lorvaraEurocodeLibrary
                 za = (sectDepth - tf)
                 ' zg − za reduces to tf/2 − shearCentrCtrlBtmFlange, so zs does not depend on
                 ' sectDepth.
-                Dim zs As Double = zg - za
+                zs = zg - za
 
                 ' Only a positive psi_f (larger compression flange) is scaled by 0.8. Example:
                 ' psi_f = 0.5, za = 0.5 gives zj = 0.8·0.5·0.25 = 0.1. Equal flanges give psi_f =
@@ -641,7 +641,7 @@ Namespace lorvaraEurocodeLibrary
             strix = strix & "psi_f                 = " & psi_f & vbLf
             strix = strix & "sectDepth             = " & sectDepth & vbLf
             strix = strix & "zj                    = " & zj & vbLf
-            strix = strix & "zs                    = " & zg & vbLf
+            strix = strix & "zs                    = " & zs & vbLf
             strix = strix & "za                    = " & za & vbLf
             strix = strix & "zj                    = " & zj & vbLf
             strix = strix & "Mcr                   = " & Mcr & vbLf & vbLf

@@ -457,11 +457,10 @@ Public Class EC_section_check
         End Select
 
         Rem Shear check
-        Dim ShearCheckList As New ArrayList
         Dim rho As Double = 0.0
         ' This must come before the high-shear step because rho needs VcRd. It also uses the
         ' unreduced fy and appends the shear log ahead of the bending log.
-        ShearCheck(SectClass, SectType, VEd, sectAreaGross, sectDepth, bt, bb, tf, tw, r, dbt, dbb, fy, gamma_M, VcRd, UFshear, strix, ShearCheckList)
+        ShearCheck(SectClass, SectType, VEd, sectAreaGross, sectDepth, bt, bb, tf, tw, r, dbt, dbb, fy, gamma_M, VcRd, UFshear, strix, out_data)
 
         Rem Bending Moment Resistance accounting for Shear
         If UFshear > 0.5 Then

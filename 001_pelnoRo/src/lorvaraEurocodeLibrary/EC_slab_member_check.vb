@@ -442,8 +442,10 @@ Public Class EC_slab_member_check
                 Dim seg_length As Double = CType(AllPts(i), pim_seg_nodes).coord - CType(AllPts(i - 1), pim_seg_nodes).coord
                 ' Each interval between break points is cut into a whole number of equal elements,
                 ' stretched to fill it exactly. Example: interval 0.25 with element length 0.1
-                ' gives Int(2.5)=2 elements of 0.125.
+                ' gives Int(2.5)=2 elements of 0.125; a shorter interval is one element. A repeated
+                ' break point that the pass above left in gives a zero interval and no element.
                 Dim seg_Element_Number As Integer = CInt(Int(seg_length / element_length_temp))
+                If seg_Element_Number = 0 And seg_length > 0 Then seg_Element_Number = 1
                 seg_length = seg_length / seg_Element_Number
                 For iter_num_el As Integer = 1 To seg_Element_Number
                     ' Increment by a full element length
@@ -512,7 +514,7 @@ Public Class EC_slab_member_check
                                 Dim xc_sym As Double = xc
 
                                 Select Case m_load_segment(j).load_type
-                                    Case en_load_type.full_UDL
+                                    Case en_load_type.full_UDL, en_load_type.none
                                         ' No transverese load scenario, full_UDL is approximated as a line load f(xc=0)
                                         bp = 1
                                         bv = 1

@@ -507,9 +507,9 @@ Namespace lorvaraEurocodeLibrary
             ' Pw is tried before coeff, so a supplied test resistance always takes precedence over
             ' the coefficient formula. -99999 is the marker for "no test value available" and is
             ' what later lines check for.
-            If Pw <> Double.NaN And Pw <> -999 And Pw <> 0.0 Then
+            If Not Double.IsNaN(Pw) And Pw <> -999 And Pw <> 0.0 Then
                 Rw_Rd_test = Pw
-            ElseIf coeff <> Double.NaN And coeff <> -999 And coeff <> 0.0 Then
+            ElseIf Not Double.IsNaN(coeff) And coeff <> -999 And coeff <> 0.0 Then
                 Rw_Rd_test = coeff * (0.5 + Sqrt(0.02 * l_a / t)) / gamma_M1
             End If
 
@@ -533,7 +533,7 @@ Namespace lorvaraEurocodeLibrary
 
             ' Pw is ByRef, so when no test value exists the caller's Pw is overwritten with the
             ' calculated resistance.
-            If Rw_Rd_test = -99999 Or Rw_Rd_test = Double.NaN Then
+            If Rw_Rd_test = -99999 Or Double.IsNaN(Rw_Rd_test) Then
                 Pw = R_wRd_calc
             End If
 
