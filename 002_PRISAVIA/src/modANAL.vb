@@ -937,6 +937,7 @@ ErrorHandler:
             FIL = FIL1 + FIL2
             SLW = lLoad.dld + lLoad.dlc_SuperPonding + lLoad.reinft + lLoad.scs + lLoad.sfi + lLoad.ssd
             Fire.SLW = SLW
+            Fire.FIL1 = FIL1
             Fire.FIL2 = FIL2
             ' The fire combination in runPIMethod uses Fire.Leff as the span, so Fire.Leff must
             ' already be set above. The call also records Fire.total_UDL.
@@ -1467,7 +1468,7 @@ ErrorHandler:
                 Dim b1 As Double = (Deck.wtr + (Deck.st - Deck.wtr - Deck.wcr) / 2) / 1000
                 Dim legLnth As Single = Deck.st - Deck.wcr
                 If legLnth < Deck.wtr Then
-                    b1 = legLnth
+                    b1 = legLnth / 1000
                 End If
                 Dim tp As Double = Deck.t / 1000
                 Dim fypd As Double = Deck.py * 1000000

@@ -41,7 +41,7 @@ Public Module modANAL2
     Public Sub calcNSLeff(ByVal beam_span As Single, ByVal Support_width As Single, ByVal deck_type As typeofdeck_index, _
                                                  ByVal deck_bearing As Single, ByVal slab_h As Single, ByVal deck_yp As Single, ByRef Leff_N As Single, ByRef clear_span As Single)
 
-        clear_span = beam_span - SupWidth / 1000
+        clear_span = beam_span - Support_width / 1000
 
         If deck_type = typeofdeck_index.Deep_Deck Then
             Leff_N = Math.Min(beam_span, clear_span + deck_bearing / 1000)
@@ -1135,7 +1135,7 @@ Public Module modANAL2
                     ' the previous shear value, not a moment.
                     For j = 1 To 10
 
-                        Vi0 = xi + deltax / 10 * j
+                        Vi0 = xi - deltax + deltax / 10 * j
 
                         temp_V0 = Ra - wa * delta(Vi0, xa, 1) - (wb - wa) / 2 / (L - xa) * delta(Vi0, xa, 2)
                         temp_V0 = temp_V0 * 1000 / ber
@@ -1820,7 +1820,7 @@ Public Module modANAL2
             dld = lLoad.dld * Europsf.gamg
             dlc = lLoad.dlc * Europsf.gamg
             ilc = lLoad.ilc * Europsf.gamq
-            Reinf = lLoad.reinft * Europsf.gamq
+            Reinf = lLoad.reinft * Europsf.gamg
 
         End If
 

@@ -295,8 +295,9 @@ Public Module modFIRE
             dcovermain = cover + 12
         ElseIf mesh_area = 786 Then
             dcovermain = cover + 15
+        Else
+            dcovermain = cover
         End If
-        dcovermain = cover
 
 
         Astir = bardia ^ 2 * 3.1415926 / 4
@@ -613,7 +614,7 @@ Public Module modFIRE
 
             ' Lightweight keeps 90% of the rise above 20. Periods not listed leave ik 0 and the
             ' table value.
-            If conc_type = 1 Then ik = 20 + (ik - 20) * 0.9
+            If conc_type = 1 And ik <> 0 Then ik = 20 + (ik - 20) * 0.9
             If ik <> 0 Then ctemp = ik
 
         End If
@@ -1164,8 +1165,8 @@ find_plot:
             Fire.Ri(3) = (VS - (1 - amDepth) * P_cen) / 1000
         Else
             VS = Var_SI * Fire.FibreSpan / 2
-            Fire.Ri(1) = (ReactionA + VS - amDepth * P_cen) / 1000
-            Fire.Ri(3) = (ReactionB + VS - (1 - amDepth) * P_cen) / 1000
+            Fire.Ri(1) = (ReactA_Tot + VS - amDepth * P_cen) / 1000
+            Fire.Ri(3) = (ReactB_Tot + VS - (1 - amDepth) * P_cen) / 1000
         End If
 
         Max_App_Mom = 0
@@ -1359,10 +1360,10 @@ find_plot:
 
 
         xl = Fire.FibreSpan * (segS - 0.5) / nseg
-        ' P_cen comes from solving Adj_mom(segS) = mom(segS) + P_cen*amDepth*xl with amDepth taken
-        ' as 1/2. The central reaction then gives exactly the curve moment at support curvature
-        ' FindPhi.
-        P_cen = ((Fire.Moment(segS) * 1000000.0 - Fire.mom(segS)) / xl * 2)
+        ' P_cen comes from solving Adj_mom(segS) = mom(segS) + P_cen*amDepth*xl, with amDepth =
+        ' (FibreSpan - xl)/FibreSpan as in ABF. The central reaction then gives exactly the curve
+        ' moment at support curvature FindPhi.
+        P_cen = ((Fire.Moment(segS) * 1000000.0 - Fire.mom(segS)) / (xl * (Fire.FibreSpan - xl) / Fire.FibreSpan))
 
 
     End Sub

@@ -46,6 +46,12 @@ Public Class BS5950Tests
 
     <Fact>
     Public Sub Graphics_51_point_branch_is_one_based()
+        ' Before analyse, or for another point count, CalcGraphics runs it before drawing.
+        Dim q = Host.Load("bs_slab.txt")
+        Assert.True(q.CalcGraphics(11))
+        Host.Near(-q.ns_Map, q.tM(6), 0.001)
+        Assert.True(q.CalcGraphics(51))
+        Host.Near(-q.ns_Map, q.tM(26), 0.001)
         Dim p = Host.Load("bs_slab.txt")
         p.analyse()
         Assert.True(p.CalcGraphics(51))

@@ -128,6 +128,10 @@ Public Class EurocodeTests
         Dim p = Host.Load("ec_slab.txt")
         Assert.Equal(0.0F, p.tM(1))
         Assert.Equal(-2147219495, p.Error_Code)
+        ' Before analyse, CalcGraphics runs it first.
+        Dim q = Host.Load("ec_slab.txt", "lLoad_ilo = 5")
+        Assert.True(q.CalcGraphics(11))
+        Host.Near(-q.ns_Map, q.tM(6), 0.001)
         p.analyse()
         Assert.True(p.CalcGraphics(11))
         Assert.Equal(3.0F, p.Position(11))

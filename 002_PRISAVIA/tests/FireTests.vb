@@ -13,6 +13,12 @@ Public Class FireTests
         Dim q = Host.Load("bs_slab.txt", "fire_prd = 120")
         q.analyse()
         Assert.True(q.fire_Mr < mr60)
+        ' The A193 bars' centres lie 7/2 mm below the cover, as an unlisted area's at 28.5 mm.
+        Dim c = Host.Load("bs_slab.txt", "mesh_type = X", "mesh_A = 193.0001", "mesh_cover = 28.5")
+        c.analyse()
+        Host.Near(mr60, c.fire_Mr, 0.00001)
+        Assert.True(c.reset())
+        Assert.Equal(0.0F, c.fire_FIL1)
     End Sub
 
     <Fact>
@@ -66,6 +72,11 @@ Public Class FireTests
         Assert.NotEqual(0.0F, p.Fire_Mi(5))
         Assert.Equal(0.0F, p.Fire_xi(11))
         Assert.Equal(-2147219489, p.Error_Code)
+        ' The fire reactions carry a 1 + 2 kN line load and a 1 + 2 kN/m load over 1 m as well.
+        Dim reactions = p.Fire_Ri(1) + p.Fire_Ri(2) + p.Fire_Ri(3)
+        Dim q = Host.Load("fibre_slab.txt", "span2 = 2.4", "addPerpendicularLoad 1 2 300 50 1500", "addParallelLoad 1 2 300 50 1000 2000")
+        Assert.True(q.analyse())
+        Host.Near(reactions + 6, q.Fire_Ri(1) + q.Fire_Ri(2) + q.Fire_Ri(3), 0.0001)
     End Sub
 
     <Fact>

@@ -1516,7 +1516,7 @@ Namespace PRISAVIA_DLL
 
     Public Property fire_FIL1() As Single
         Get
-            fire_FIL1 = modGLB.FIL1
+            fire_FIL1 = modGLB.Fire.FIL1
         End Get
         Friend Set(ByVal Value As Single)
             modGLB.Fire.FIL1 = Value
@@ -4281,6 +4281,13 @@ L0:     Error_Code = Err.Number
         Dim savednPoints As Integer = nPoints
         Dim needToAnalyse As Boolean = False
 
+        ' The Eurocode curves are read from the analysis results, so with no analyse since the
+        ' last reset or failure it runs first (it also sets curProject.icode).
+        If Not savedAnalyseCalledFlag And lcurProject_icode = design_code.EC3_EC4 Then
+            InitFlag = True
+            If Not analyse() Then Return False
+        End If
+
         ' BS5950 fills 1-based arrays with slot 0 unused. The Eurocode branch below fills 0-based
         ' arrays.
         If curProject.icode = design_code.BS5950 Then
@@ -4289,6 +4296,36 @@ L0:     Error_Code = Err.Number
             ' so they must hold entries 1 to 51. Any other count takes the interpolating branch
             ' below.
             If NumberOfPoints = 51 Then
+                ' Error trapping starts here, and the run that the request needs is done before
+                ' the arrays are filled from its results.
+                On Error GoTo L0
+                ' The flag stays False until the end, so any failure below leaves the index
+                ' properties reporting that CalcGraphics has not been called.
+                CalcGraphicsCalledFlag = False
+                ClearErrorProps()
+
+                If NumberOfPoints <= 0 Then
+                    Error_Code = -2147219498
+                    Error_Message = "NumberOfPoints value should be greater than 0."
+                    Error_Source = "Method: CalcGraphics"
+                    Return False
+                End If
+
+                ' A rerun is needed when the request differs from nPoints, or when analyse has not
+                ' succeeded since the last reset or failure.
+                If savednPoints <> NumberOfPoints Then
+                    needToAnalyse = True
+                ElseIf Not savedAnalyseCalledFlag Then
+                    needToAnalyse = True
+                End If
+
+                ' nPoints is switched to the request for this run and restored at the end of the
+                ' method.
+                If needToAnalyse Then
+                    InitFlag = True
+                    nPoints = NumberOfPoints
+                    If Not analyse() Then Return False
+                End If
 
                 ReDim tMa(NumberOfPoints)
                 ReDim tVa(NumberOfPoints)
@@ -4358,12 +4395,8 @@ L0:     Error_Code = Err.Number
                         DefTa(ii) = MomDefTemp / EI * (NS.defpr + NS.def + NS.defA)
                     Next ii
                 End If
-
-                ' Error trapping starts here. An exception while filling the arrays above reaches
-                ' the COM caller directly instead of Error_Code.
+            Else
                 On Error GoTo L0
-                ' The flag stays False until the end, so any failure below leaves the index
-                ' properties reporting that CalcGraphics has not been called.
                 CalcGraphicsCalledFlag = False
                 ClearErrorProps()
 
@@ -4374,22 +4407,17 @@ L0:     Error_Code = Err.Number
                     Return False
                 End If
 
-                ' A rerun is needed when the request differs from nPoints, or when analyse has not
-                ' succeeded since the last reset or failure.
                 If savednPoints <> NumberOfPoints Then
                     needToAnalyse = True
                 ElseIf Not savedAnalyseCalledFlag Then
                     needToAnalyse = True
                 End If
 
-                ' nPoints is switched to the request for this run and restored at the end of the
-                ' method.
                 If needToAnalyse Then
                     InitFlag = True
                     nPoints = NumberOfPoints
                     If Not analyse() Then Return False
                 End If
-            Else
 
                 Dim objclsUlts As New pelnoRo.lorvaraEurocodeSupportCalcs.lorvara_cls_utils
 
@@ -4470,35 +4498,11 @@ L0:     Error_Code = Err.Number
                         DefTa(ii) = MomDefTemp / EI * (NS.defpr + NS.def + NS.defA)
                     Next ii
                 End If
-
-                On Error GoTo L0
-                CalcGraphicsCalledFlag = False
-                ClearErrorProps()
-
-                If NumberOfPoints <= 0 Then
-                    Error_Code = -2147219498
-                    Error_Message = "NumberOfPoints value should be greater than 0."
-                    Error_Source = "Method: CalcGraphics"
-                    Return False
-                End If
-
-                If savednPoints <> NumberOfPoints Then
-                    needToAnalyse = True
-                ElseIf Not savedAnalyseCalledFlag Then
-                    needToAnalyse = True
-                End If
-
-                If needToAnalyse Then
-                    InitFlag = True
-                    nPoints = NumberOfPoints
-                    If Not analyse() Then Return False
-                End If
             End If
         ElseIf curProject.icode = design_code.EC3_EC4 Then
 
             ' Eurocode curves are taken from element results in rslt_pim and resampled onto
-            ' NumberOfPoints evenly spaced positions from 0. This branch neither runs analyse nor
-            ' traps errors, so those results must already exist.
+            ' NumberOfPoints evenly spaced positions from 0. This branch traps no errors.
             Dim dx_EC As Double
             Dim PositionZX() As Double = Nothing
             Dim DispXZEC2() As Object
