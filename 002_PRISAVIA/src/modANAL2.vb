@@ -2267,13 +2267,13 @@ Public Module modANAL2
         Dim shear_a As Single = 0
         Dim defC As Single, Ixh_new As Single
         Dim shear_b As Single = 100
-        Dim vari1juice As String = ""
+        Dim strix As String = ""
         Dim EIhn As Single, d5 As Single, d1 As Single, d2 As Single, d3 As Single, d4 As Single
         Dim EIhog_k As Single, EIhog_m As Single
         Dim itterate_calc As Boolean
 
         itterate_calc = (Not defC = 0)
-        chkV(itterate_calc, W, VaIL, d1, d2, d3, d4, d5, vari1juice)
+        chkV(itterate_calc, W, VaIL, d1, d2, d3, d4, d5, strix)
         defC = itterate_calc
 
         '______________________________________________________________

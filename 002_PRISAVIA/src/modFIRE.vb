@@ -203,7 +203,7 @@ Public Module modFIRE
         Dim Balance As Single
         Dim Btm As Single
         Dim Alpha As Single
-        Dim dgorb As Single
+        Dim nSlices As Single
         Dim AcenPC As Single
         Dim dcovermain As Single
         Dim DepPen As Single
@@ -211,7 +211,7 @@ Public Module modFIRE
         Dim DT As Single
         Dim YVar As Single
         Dim DesAst As Single
-        Dim Kazero As Single
+        Dim CosAlpha As Single
         Dim BendCurv As Single
         Dim Dmovea As Single
         Dim ycen As Single
@@ -368,15 +368,15 @@ Public Module modFIRE
             vf = (Deckht ^ 2 + y ^ 2) ^ 0.5
 
             'deckwall location
-            dgorb = 25
+            nSlices = 25
 
             DECP = 0
 
             ' The web is cut into 25 slices. Each slice depth is projected onto the vertical and
             ' clamped between DesAst and DesAst + Deckht.
-            For Slice = 0 To dgorb - 1
+            For Slice = 0 To nSlices - 1
 
-                temp = (Slice + 0.5) * (y + ycen) / dgorb + Loc_y_val
+                temp = (Slice + 0.5) * (y + ycen) / nSlices + Loc_y_val
                 Loc1 = temp * Deckht / vf
                 If Loc1 < DesAst Then Loc1 = DesAst
                 If temp > Loc_y_val + y AndAlso Loc1 > Deckht + DesAst Then Loc1 = Deckht + DesAst
@@ -384,7 +384,7 @@ Public Module modFIRE
                 If lError_Code Then Exit Sub
                 Call Barstrength(FyT, TP)
                 Area = meshpy * FyT * mesh_area
-                DECP = DECP + Area * (y + ycen) / dgorb
+                DECP = DECP + Area * (y + ycen) / nSlices
             Next Slice
 
             Ttop = (CSNleft + DECP) / (yp + ycen + y)
@@ -464,7 +464,7 @@ Public Module modFIRE
             m0 = 0.1
 
             Alpha = (top - bot) / 2 / Deckht
-            Kazero = Math.Cos(Math.Atan(Alpha))
+            CosAlpha = Math.Cos(Math.Atan(Alpha))
             YVar = 0
 
             BendCurv = 0
@@ -481,7 +481,7 @@ Public Module modFIRE
 
                 For Btm = 1 To DT
                     Ycom = Btm * Loc1 - Loc1 / 2
-                    Ciu = Ycom * Kazero
+                    Ciu = Ycom * CosAlpha
                     temp = Ciu
                     If BendCurv < temp Then temp = BendCurv
                     Rbar = temp
