@@ -765,7 +765,6 @@ ErrorHandler:
     Public Sub chkCSDeflection(ByVal nospans As Integer, ByRef Fail As Boolean, ByRef strix As String)
         ' checks the deflection of the deck at the construction stage and, for continuous decks,
         ' the interaction at the internal support under serviceability loads
-        Dim bNg As Boolean = True
         ' ufs.def is shared by all deflection and frequency checks and keeps only the largest
         ' ratio.
         Dim efc As Single
@@ -782,7 +781,7 @@ ErrorHandler:
                     'UK NA reduced definition of limiting deflection terms
                     efc = Math.Min(Slab.h / 10, Math.Min(Deck.Leff * 1000 / lLoad.cdLnP, lLoad.cdLAnP))
                     lLoad.cdLnPcrit = efc
-                ElseIf pondingFlag = bNg Then
+                ElseIf pondingFlag Then
                     efc = Math.Min(Deck.Leff * 1000 / lLoad.cdL, lLoad.cdLA)
                     lLoad.cdLPcrit = efc
                     lLoad.cdLnPcrit = Math.Min(Slab.h / 10, Math.Min(Deck.Leff * 1000 / lLoad.cdLnP, lLoad.cdLAnP))
